@@ -1,0 +1,53 @@
+Partial Class frmOptions
+	Inherits System.Windows.Forms.Form
+
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents lblGeneralHelp As System.Windows.Forms.Label
+    Friend WithEvents ImageList1 As System.Windows.Forms.ImageList
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents FolderBrowserDialog1 As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents chkAutoSwitch As System.Windows.Forms.CheckBox
+    Friend WithEvents cmbWorkMode As System.Windows.Forms.ComboBox
+    Friend WithEvents Panel_Net As System.Windows.Forms.Panel
+    Friend WithEvents grpConnection_Net As System.Windows.Forms.GroupBox
+    Friend WithEvents grpcRM_Net As System.Windows.Forms.GroupBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbDatabase_Net As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbServer_Net As System.Windows.Forms.ComboBox
+    Friend WithEvents rbAuth_SQL_Net As System.Windows.Forms.RadioButton
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents rbAuth_Win_Net As System.Windows.Forms.RadioButton
+    Friend WithEvents txtSQLPassword_Net As System.Windows.Forms.TextBox
+    Friend WithEvents Label5 As System.Windows.Forms.Label
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents btnConnTest_Net As System.Windows.Forms.Button
+    Friend WithEvents cmbcRMUser_Net As System.Windows.Forms.ComboBox
+    Friend WithEvents Label6 As System.Windows.Forms.Label
+    Friend WithEvents btnProjectPath_Net As System.Windows.Forms.Button
+    Friend WithEvents txtProjectPath_Net As System.Windows.Forms.TextBox
+    Friend WithEvents Label7 As System.Windows.Forms.Label
+    Friend WithEvents btnPhotoPath_Net As System.Windows.Forms.Button
+    Friend WithEvents txtPhotoPath_Net As System.Windows.Forms.TextBox
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents Panel_Local As System.Windows.Forms.Panel
+    Friend WithEvents grpcRM_Local As System.Windows.Forms.GroupBox
+    Friend WithEvents btnPhotoPath_Local As System.Windows.Forms.Button
+    Friend WithEvents txtPhotoPath_Local As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents btnProjectPath_Local As System.Windows.Forms.Button
+    Friend WithEvents txtProjectPath_Local As System.Windows.Forms.TextBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents cmbcRMUser_Local As System.Windows.Forms.ComboBox
+    Friend WithEvents grpConnection_Local As System.Windows.Forms.GroupBox
+    Friend WithEvents cmbDatabase_Local As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbServer_Local As System.Windows.Forms.ComboBox
+    Friend WithEvents GroupBox7 As System.Windows.Forms.GroupBox
+    Friend WithEvents btnConnTest_Local As System.Windows.Forms.Button
+    Friend WithEvents txtSQLPassword_Local As System.Windows.Forms.TextBox
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents rbAuth_SQL_Local As System.Windows.Forms.RadioButton
+    Friend WithEvents Label14 As System.Windows.Forms.Label
+End Class

@@ -1,0 +1,53 @@
+Partial Class frmOptions
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents OeffentlicherOrdnerabVistaToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents GemeinsameDateienToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents AnwendungsdatenToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HomeVerzeichnisToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents HomeLaufwerkToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents WindowsLaufwerkToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DomaenennameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DomaenenservernameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ComputernameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnCollapseProps As System.Windows.Forms.Button
+    Friend WithEvents btnExpandProps As System.Windows.Forms.Button
+    Friend WithEvents btnAutoModel As System.Windows.Forms.Button
+    Friend WithEvents btnSaveSettings As System.Windows.Forms.Button
+    Friend WithEvents btnLoadSettings As System.Windows.Forms.Button
+    Friend WithEvents cmbSQLUser_Net As System.Windows.Forms.ComboBox
+    Friend WithEvents cmbSQLUser_Local As System.Windows.Forms.ComboBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents btnLicense As System.Windows.Forms.Button
+    Friend WithEvents txtcRMPW_Local As System.Windows.Forms.TextBox
+    Friend WithEvents Label22 As System.Windows.Forms.Label
+    Friend WithEvents txtcRMPW_Net As System.Windows.Forms.TextBox
+    Friend WithEvents Label21 As System.Windows.Forms.Label
+    Friend WithEvents ImageList2 As System.Windows.Forms.ImageList
+    Friend WithEvents lblDatamodel As System.Windows.Forms.Label
+    Friend WithEvents lblStructure As System.Windows.Forms.Label
+    Friend WithEvents lblSettings As System.Windows.Forms.Label
+    Friend WithEvents lblLicense As System.Windows.Forms.Label
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents lblWorkmode As System.Windows.Forms.Label
+    Friend WithEvents GroupBox5 As System.Windows.Forms.GroupBox
+    Friend WithEvents lblView As System.Windows.Forms.Label
+    Friend WithEvents btnClose As System.Windows.Forms.Button
+    Private WithEvents UltraTabControl1 As Infragistics.Win.UltraWinTabControl.UltraTabControl
+    Private WithEvents UltraTabSharedControlsPage1 As Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage
+    Private WithEvents UltraTabPageControl1 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Private WithEvents UltraTabPageControl2 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Private WithEvents UltraTabPageControl3 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Private WithEvents UltraSplitter1 As Infragistics.Win.Misc.UltraSplitter
+    Private WithEvents grdGeneral As Infragistics.Win.UltraWinGrid.UltraGrid
+    Private WithEvents UltraToolTipManager1 As Infragistics.Win.UltraWinToolTip.UltraToolTipManager
+    Private WithEvents UltraTabControl2 As Infragistics.Win.UltraWinTabControl.UltraTabControl
+    Private WithEvents UltraTabSharedControlsPage2 As Infragistics.Win.UltraWinTabControl.UltraTabSharedControlsPage
+    Private WithEvents UltraTabPageControl4 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Private WithEvents UltraTabPageControl5 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Private WithEvents UltraTabPageControl6 As Infragistics.Win.UltraWinTabControl.UltraTabPageControl
+    Friend WithEvents btnForceTriggers As Button
+    Friend WithEvents PersonKennungToolStripMenuItem As ToolStripMenuItem
+    Friend WithEvents FirmaKennungToolStripMenuItem As ToolStripMenuItem
+End Class
