@@ -18,6 +18,54 @@ Public Class Log
         Warning = 2
         Info = 3
         Detail = 4
+        ' Namen, unter denen die Aufrufer dieselben Stufen schreiben
+        UNILOG_ERROR = [Error]
+        UNILOG_ERR = [Error]
+        UNILOG_ERROR_MSG = [Error]
+        UNILOG_MSGLEVEL_ERROR = [Error]
+        UNILOG_MSGLEVELERROR = [Error]
+        UNILOG_DB_ERROR = [Error]
+        UNILOG_CONNECTION_FAILED = [Error]
+        UNILOG_FATAL = [Error]
+        UNILOG_MSGLEVEL_FATAL_ERROR = [Error]
+        UNILOG_MSGLEVEL_UNEXPECTED = [Error]
+        LOGLEVEL_ERROR = [Error]
+        LEVEL_ERROR = [Error]
+        LL_ERROR = [Error]
+        UL_ERROR = [Error]
+        FAILURE = [Error]
+        Disaster = [Error]
+        UNILOG_WARNING = Warning
+        UNILOG_WARN = Warning
+        UNILOG_WARNING_MSG = Warning
+        UNILOG_WARNING_L1 = Warning
+        UNILOG_MSGLEVEL_WARNING = Warning
+        LEVEL_WARNING = Warning
+        LL_WARNING = Warning
+        WARNING_MSG = Warning
+        UNILOG_INFO = Info
+        UNILOG_INFO_MSG = Info
+        UNILOG_INFORMATION_MSG = Info
+        UNILOG_MSGLEVEL_INFO = Info
+        UNILOG_MSGLEVELINFO = Info
+        UNILOG_MSGLEVELNOTE = Info
+        UNILOG_SYSTEMINFO = Info
+        UNILOG_MESSAGE = Info
+        UNILOG_LEVEL_MESSAGE = Info
+        LOG_INFO = Info
+        LL_INFO = Info
+        ElseMsg = Info
+        UNILOG_DEBUG = Detail
+        UNILOG_DEBUG2 = Detail
+        UNILOG_DEBUG_INFO = Detail
+        UNILOG_DEBUG_INFO_L3 = Detail
+        UNILOG_TRACE = Detail
+        UNILOG_CONFIG = Detail
+        UNILOG_MESSAGEDETAIL = Detail
+        UNILOG_MSGLEVEL_FINEST = Detail
+        LOGLEVEL_DEBUG = Detail
+        LEVEL_DEBUG = Detail
+        DEBUG_VERBOSE = Detail
     End Enum
 
     ''' <summary>
@@ -235,8 +283,9 @@ Public Class Log
                     Try
                         If Not thrdLogTracer Is Nothing Then
                             ' Abort is repeated until the worker reaches a terminal state. Each
-                            ' round waits up to 1 second in Join.
-                            Do Until Me.thrdLogTracer.ThreadState = ThreadState.Aborted OrElse Me.thrdLogTracer.ThreadState = ThreadState.Stopped OrElse Me.thrdLogTracer.ThreadState = ThreadState.Unstarted
+                            ' round waits up to 1 second in Join. Mono keeps AbortRequested beside
+                            ' Stopped, so the state is tested by its flags.
+                            Do Until (Me.thrdLogTracer.ThreadState And (ThreadState.Aborted Or ThreadState.Stopped Or ThreadState.Unstarted)) <> 0
                                 bolStopLogWorker = True
                                 Me.thrdLogTracer.Abort()
                                 thrdLogTracer.Join(1000)
@@ -318,7 +367,7 @@ Public Class Log
     ''' <param name="ModuleName">Name des aufrufenden Modules (Klasse/Formularname)</param>
     ''' <param name="ProcedureName">Name der aufrufenden Procedure</param>
     ''' <param name="ThreadID">ThreadID der aufrufenden procedure (macht nur in Ausnahmefällen einen Sinn anzugeben)</param>
-    Public Overloads Sub Write(Message As String, MessageLevel As UNILOG_MSGLEVEL, ModuleName As String, ProcedureName As String, Optional ThreadID As String = "")
+    Public Overloads Sub Write(Message As String, Optional MessageLevel As UNILOG_MSGLEVEL = UNILOG_MSGLEVEL.Error, Optional ModuleName As String = "", Optional ProcedureName As String = "", Optional ThreadID As String = "")
         ' eingentliche Logging-Methode
         If bolDisposed = True Then Exit Sub
         ' relevant?

@@ -110,6 +110,11 @@ Partial Public Class ADXOlForm_MailAssignment
         If grdLinks.ActiveCell IsNot Nothing Then e.Cancel = (grdLinks.ActiveCell.Column.Key <> "Check")
     End Sub
 
+    Private Sub grdContacts_BeforeEnterEditMode(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles grdContacts.BeforeEnterEditMode, grdCategories.BeforeEnterEditMode
+        Dim grd As Infragistics.Win.UltraWinGrid.UltraGrid = CType(sender, Infragistics.Win.UltraWinGrid.UltraGrid)
+        If grd.ActiveCell IsNot Nothing Then e.Cancel = (grd.ActiveCell.Column.Key <> "Check")
+    End Sub
+
 	Private Sub grdLinks_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles grdLinks.KeyPress
 		Select Case e.KeyChar
 			Case Chr(13)
@@ -133,7 +138,7 @@ Partial Public Class ADXOlForm_MailAssignment
 		End If
 	End Sub
 
-	Private Sub grdLinks_InitializeRow(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeRowEventArgs) Handles grdLinks.InitializeRow
+	Private Sub grdLinks_InitializeRow(ByVal sender As Object, ByVal e As Infragistics.Win.UltraWinGrid.InitializeRowEventArgs) Handles grdLinks.InitializeRow, grdContacts.InitializeRow, grdCategories.InitializeRow
 		If bolMultiSelection Then
 			If IsNullOrNothing(e.Row.Cells("Check").Value, True) = True Then
                 e.Row.Appearance.BackColor = System.Drawing.Color.LightSalmon
@@ -142,12 +147,16 @@ Partial Public Class ADXOlForm_MailAssignment
 	End Sub
 
 #Region "cRM Links"
-    Private Sub grdcRMLinks_BeforeEnterEditMode(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles grdcRMLinks.BeforeEnterEditMode
+    Private Sub grdcRMLinks_BeforeEnterEditMode(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles grdcRMLinks.BeforeEnterEditMode, grdcRMContacts.BeforeEnterEditMode
         e.Cancel = True
     End Sub
 
     Private Sub grdcRMLinks_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdcRMLinks.KeyUp
         If e.KeyCode = Keys.Delete Then RemovecRMLink()
+    End Sub
+
+    Private Sub grdcRMContacts_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles grdcRMContacts.KeyUp
+        If e.KeyCode = Keys.Delete Then RemovecRMContact()
     End Sub
 
 #End Region

@@ -91,6 +91,27 @@ Partial Public Class ADXOlForm_MailAssignment
         End If
     End Sub
 
+    Private Sub grdContacts_DoubleClick(sender As Object, e As EventArgs) Handles grdContacts.DoubleClick, grdcRMContacts.DoubleClick
+        Dim grd As Infragistics.Win.UltraWinGrid.UltraGrid = CType(sender, Infragistics.Win.UltraWinGrid.UltraGrid)
+        If grd.ActiveRow IsNot Nothing Then ShowcRMEntry(grd.ActiveRow.Cells("Table").Value, grd.ActiveRow.Cells("SID").Value)
+    End Sub
+
+    Private Sub grdContacts_KeyPress(sender As Object, e As KeyPressEventArgs) Handles grdContacts.KeyPress, grdcRMContacts.KeyPress
+        If e.KeyChar = Chr(13) Then grdContacts_DoubleClick(sender, e)
+    End Sub
+
+    Private Sub cRMContact_Remove_Click(sender As Object, e As EventArgs) Handles cRMContact_Remove.Click
+        RemovecRMContact()
+    End Sub
+
+    Private Sub RemovecRMContact()
+        If Me.grdcRMContacts.ActiveRow IsNot Nothing Then
+            If MsgBox(GetCultureString("000073"), MsgBoxStyle.YesNo + MsgBoxStyle.Question, GetCultureString("000074")) = MsgBoxResult.Yes Then
+                Me.grdcRMContacts.ActiveRow.Delete(False)
+            End If
+        End If
+    End Sub
+
     Private Sub cRMLink_Remove_Click(sender As Object, e As EventArgs) Handles cRMLink_Remove.Click
         RemovecRMLink()
     End Sub
@@ -103,6 +124,10 @@ Partial Public Class ADXOlForm_MailAssignment
                 Me.grdcRMLinks.ActiveRow.Delete(False)
             End If
         End If
+    End Sub
+
+    Private Sub UltraSplitter1_SplitterDragCompleted(sender As Object, e As Infragistics.Win.Misc.SplitterDragCompletedEventArgs) Handles UltraSplitter1.SplitterDragCompleted
+        objConnector.Settings.MailZuordnung_Kontakte = grpContacts.Width
     End Sub
 
     Private Sub UltraSplitter2_SplitterDragCompleted(sender As Object, e As Infragistics.Win.Misc.SplitterDragCompletedEventArgs) Handles UltraSplitter2.SplitterDragCompleted

@@ -20,32 +20,6 @@ Partial Public Class ADXOlForm_MailAssignment
     Private lstLinks As New List(Of String)
 
 
-    ''' <summary>
-    ''' One entry per contact assigned to a mail; strMailSID ties it to that mail.
-    ''' </summary>
-    Private Structure MailConcern
-        Dim strMailSID As String
-        Dim strCRMid As String
-        Dim strCRMparentId As String
-        Dim strRepName As String
-        Dim strConcerned As String
-        Dim strCRMType As String
-        Dim strCRMGender As String
-        Dim strCRMcMob As String
-        Dim strCRMcCity As String
-        Dim strCRMcStreet As String
-        Dim strCRMcPLZ As String
-        Dim strCRMcPNumber As String
-        Dim strCRMcMail As String
-    End Structure
-    ''' <summary>
-    ''' One entry per link target assigned to a mail, keyed by strMailSID like MailConcern.
-    ''' </summary>
-    Private Structure MailLink
-        Dim strMailSID As String
-        Dim strTarget As String
-        Dim strTargetID As String
-    End Structure
 
     Private bolMultiSelection As Boolean = False
     Private bolShowCategories As Boolean = False

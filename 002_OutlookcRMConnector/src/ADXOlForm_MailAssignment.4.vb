@@ -48,7 +48,7 @@ Partial Public Class ADXOlForm_MailAssignment
                         ' grids are rebuilt.
                         strOldActiveTab = Me.UltraTabControl1.ActiveTab.Key
                     End If
-                    If objConnector.CurrentMode <> Outlook_cRMConnector.clsConnector.ConnectorMode.CM_INACTIVE Then
+                    If objConnector.CurrentMode <> Outlook_cRMConnector.clsConnector.ConnectorMode.InActive Then
                         If (Me.FolderObj IsNot Nothing) Then
                             Try
                                 ' A folder switch drops the cached selection key, so the first

@@ -104,11 +104,11 @@ Partial Public Class ADXOlForm_MailAssignment
                     Query = Query & "  FROM [dbo].[" & .Table_PERSONEN & "] p"
 
                     Select Case objConnector.Settings.Db_RightsFunction
-                        Case rights.RightsFunction
+                        Case enumRightsFunction.RightsFunction
                             ' The inner join keeps only SIDs that the rights table function
                             ' returns for this table, the current user name and 'OLC'.
                             Query = Query & vbNewLine & "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .Table_PERSONEN & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')) r ON r.[SID] = p.[" & .PERS_SID & "]"
-                        Case rights.InListOperator
+                        Case enumRightsFunction.InListOperator
                             Query = Query & vbNewLine _
                                     & " WHERE (p.[" & .PERS_SID & "] NOT IN (" _
                                     & "SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .Table_PERSONEN & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')))"
@@ -205,9 +205,9 @@ Partial Public Class ADXOlForm_MailAssignment
                     Query = Query & "  FROM [dbo].[" & .Table_FIRMEN & "] f"
 
                     Select Case objConnector.Settings.Db_RightsFunction
-                        Case rights.RightsFunction
+                        Case enumRightsFunction.RightsFunction
                             Query = Query & vbNewLine & "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .Table_FIRMEN & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')) r ON r.[SID] = f.[" & .FIRM_SID & "]"
-                        Case rights.InListOperator
+                        Case enumRightsFunction.InListOperator
                             Query = Query & vbNewLine _
                                     & " WHERE (f.[" & .FIRM_SID & "] NOT IN (" _
                                     & "SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .Table_FIRMEN & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')))"
@@ -314,9 +314,9 @@ Partial Public Class ADXOlForm_MailAssignment
                                 End If
 
                                 Select Case objConnector.Settings.Db_RightsFunction
-                                    Case rights.RightsFunction
+                                    Case enumRightsFunction.RightsFunction
                                         FullQuery = FullQuery & vbNewLine & "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .LINK_Main_Table(cnt) & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')) r ON r.[SID] = m.[" & .LINK_Main_ID(cnt) & "]"
-                                    Case rights.InListOperator
+                                    Case enumRightsFunction.InListOperator
                                         FullQuery = FullQuery & vbNewLine _
                                                 & " WHERE (m.[" & .LINK_Main_ID(cnt) & "] NOT IN (" _
                                                 & "SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .LINK_Main_Table(cnt) & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')))"

@@ -9,7 +9,7 @@ Public Class clsCategorySyncer
   Public cRMCategories_new() As String = Nothing
 
   Public Sub New(OLCategories As String, cRMCategorySIDs() As String,
-                 Direction As Int32, Type As Int32, WithDefaultCategory As Boolean)
+                 Direction As Int32, Optional Type As Int32 = CategoryType.Contact, Optional WithDefaultCategory As Boolean = False)
     Dim int_Assignments As Int32 = 0
     ' Row 0 holds the system's identifiers and row 1 the matching names, one column per category.
     Dim arrCategories As String(,) = GetcRMCategories(Type)

@@ -929,11 +929,11 @@ Public Class clsConnector : Implements IDisposable
         End Select
         ' Only these five actions are queued, and any other action is dropped.
         Select Case EventData.ActionType
-            Case EventActionType.Delete,
-                 EventActionType.Modify,
-                 EventActionType.Insert,
-                 EventActionType.Dump,
-                 EventActionType.Synchronize
+            Case EventActionType.EntryDeleted,
+                 EventActionType.EntryEdited,
+                 EventActionType.EntryAdded,
+                 EventActionType.DistributionDeleted,
+                 EventActionType.AboDeleted
                 EventAction = EventData.ActionType
             Case Else
                 bolSkip = True

@@ -2336,30 +2336,30 @@ Public Class clsDumpMail
             Dim strLinkIndex As String = (i + 1).ToString
             ' LINK_Model 1 means the mail column holds the sub-record ID (DbFldMail_zRECID) and
             ' the sub table is configured. Otherwise the column holds the main record ID.
-            Dim bolIsCSCategorized As Boolean = CBool(IIf(objConnector.Settings.get_LINK_Model(i + 1) = 1, True, False))
+            Dim bolIsCSCategorized As Boolean = CBool(IIf(objConnector.Settings.LINK_Model(i + 1) = 1, True, False))
 
             ' A link is used only when its column in the communication table is configured.
-            objLink.IsUsed = objConnector.Settings.get_KOMM_SID_Link(i + 1).Trim.Length > 0
+            objLink.IsUsed = objConnector.Settings.KOMM_SID_Link(i + 1).Trim.Length > 0
             With objLink
                 If objLink.IsUsed Then bolHasActiveLinks = True
 
-                .LinkName_Singular = objConnector.Settings.get_LINK_Name_Singular(i + 1)
-                .LinkName_Plural = objConnector.Settings.get_LINK_Name_Plural(i + 1)
-                .RefPattern = objConnector.Settings.get_LINK_Pattern(i + 1)
-                .DbFldMail_RECID = CStr(IIf(bolIsCSCategorized, "", objConnector.Settings.get_KOMM_SID_Link(i + 1)))
-                .DbTblMain = objConnector.Settings.get_LINK_Main_Table(i + 1)
-                .DbFldMain_SID = objConnector.Settings.get_LINK_Main_ID(i + 1)
-                .DbFldMain_Name = objConnector.Settings.get_LINK_Identifier(i + 1)
-                .DbFldMain_Info = objConnector.Settings.get_LINK_Info1(i + 1)
-                .DbFldMain_Info2 = objConnector.Settings.get_LINK_Info2(i + 1)
-                .DbFldMain_Info3 = objConnector.Settings.get_LINK_Info3(i + 1)
+                .LinkName_Singular = objConnector.Settings.LINK_Name_Singular(i + 1)
+                .LinkName_Plural = objConnector.Settings.LINK_Name_Plural(i + 1)
+                .RefPattern = objConnector.Settings.LINK_Pattern(i + 1)
+                .DbFldMail_RECID = CStr(IIf(bolIsCSCategorized, "", objConnector.Settings.KOMM_SID_Link(i + 1)))
+                .DbTblMain = objConnector.Settings.LINK_Main_Table(i + 1)
+                .DbFldMain_SID = objConnector.Settings.LINK_Main_ID(i + 1)
+                .DbFldMain_Name = objConnector.Settings.LINK_Identifier(i + 1)
+                .DbFldMain_Info = objConnector.Settings.LINK_Info1(i + 1)
+                .DbFldMain_Info2 = objConnector.Settings.LINK_Info2(i + 1)
+                .DbFldMain_Info3 = objConnector.Settings.LINK_Info3(i + 1)
                 .WithSubTable = bolIsCSCategorized
-                .DbFldMail_zRECID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.get_KOMM_SID_Link(i + 1), ""))
-                .DbTblSub = CStr(IIf(bolIsCSCategorized, objConnector.Settings.get_LINK_Sub_Table(i + 1), ""))
-                .DbFldSub_SID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.get_LINK_Sub_ID(i + 1), ""))
-                .DbFldSub_MainSID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.get_LINK_Sub_MAINID(i + 1), ""))
-                .DbFld_OrgSID = objConnector.Settings.get_LINK_FIRMID(i + 1)
-                .DbFld_PersSID = objConnector.Settings.get_LINK_PERSID(i + 1)
+                .DbFldMail_zRECID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.KOMM_SID_Link(i + 1), ""))
+                .DbTblSub = CStr(IIf(bolIsCSCategorized, objConnector.Settings.LINK_Sub_Table(i + 1), ""))
+                .DbFldSub_SID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.LINK_Sub_ID(i + 1), ""))
+                .DbFldSub_MainSID = CStr(IIf(bolIsCSCategorized, objConnector.Settings.LINK_Sub_MAINID(i + 1), ""))
+                .DbFld_OrgSID = objConnector.Settings.LINK_FIRMID(i + 1)
+                .DbFld_PersSID = objConnector.Settings.LINK_PERSID(i + 1)
 
                 .Rec_LinkNames = Nothing
                 .Rec_MainSIDs = Nothing

@@ -25,7 +25,7 @@ Public Class clsEvents_Folders
 
         ' Prüfen, ob der Connector aktiv ist
         If Not objConnector Is Nothing Then
-            If objConnector.CurrentMode <> ConnectorMode.Disabled Then
+            If objConnector.CurrentMode <> clsConnector.ConnectorMode.InActive Then
                 objLogger.Write("Start...", UNILOG_MSGLEVEL.UNILOG_DEBUG2, MethodBase.GetCurrentMethod.DeclaringType.Name, MethodBase.GetCurrentMethod.Name, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString())
 
                 Try

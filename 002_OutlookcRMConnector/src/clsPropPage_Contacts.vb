@@ -148,7 +148,7 @@ Partial Public Class clsPropPage_Contacts
             .Add(GetCultureString("000350"))
             ' Optional items follow the fixed first item, so their index depends on configuration;
             ' handlers and DisplaySettings match on text.
-            If objConnector.Settings.Db_ObjectState("TrAbo") = clsSettings.DbObjectState.Activated Then
+            If objConnector.Settings.Db_ObjectState("TrAbo") = DbObjectState.Found Then
                 .Add(GetCultureString("000355"))
             End If
             If (objConnector.Settings.Table_VERTEILER.Length > 0 AndAlso objConnector.Settings.Table_zVERTEILER.Length > 0) Then cmbcRMItemMode.Items.Add(GetCultureString("000356"))
@@ -652,7 +652,7 @@ Partial Public Class clsPropPage_Contacts
                 Case 2
                     strTemp = GetCultureString("000350")
                 Case Else
-                    If objConnector.Settings.Db_ObjectState("TrAbo") = clsSettings.DbObjectState.Activated Then
+                    If objConnector.Settings.Db_ObjectState("TrAbo") = DbObjectState.Found Then
                         strTemp = GetCultureString("000355")
                     Else
                         strTemp = GetCultureString("000350")
@@ -725,7 +725,7 @@ Partial Public Class clsPropPage_Contacts
 
             ' Category controls need either the category model or both PERS and FIRM category
             ' fields.
-            If objConnector.Settings.CategoryModel = clsSettings.contactProperty.Categroy OrElse
+            If objConnector.Settings.CategoryModel = 1 OrElse
                         (objConnector.Settings.PERS_Kategorie.Length > 0 AndAlso objConnector.Settings.FIRM_Kategorie.Length > 0) Then
                 chkUseCategories.Visible = True
                 cmbCategoryTarget.Visible = True
@@ -831,13 +831,13 @@ Partial Public Class clsPropPage_Contacts
             ' every row. The user name goes through GetSQLString; table and column names come from
             ' settings and are only wrapped in brackets.
             Select Case objConnector.Settings.Db_RightsFunction
-                Case clsSettings.DB_RIGHTSFUNCTION.BOTH
+                Case enumRightsFunction.RightsFunction
                     strSQL = "SELECT v.[" & .VERT_SID & "]" & vbNewLine &
                              "     , v.[" & .VERT_Name & "]" & vbNewLine &
                              "  FROM [" & .Table_VERTEILER & "] v" & vbNewLine &
                              "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .Table_VERTEILER & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ", 'OLC')) r ON r.[SID] = v.[" & .VERT_SID & "] " & vbNewLine &
                              "ORDER BY v.[" & .VERT_Name & "]"
-                Case clsSettings.DB_RIGHTSFUNCTION.EXCLUDE
+                Case enumRightsFunction.InListOperator
                     strSQL = "SELECT v.[" & .VERT_SID & "]" & vbNewLine &
                                  "     , v.[" & .VERT_Name & "]" & vbNewLine &
                                  "  FROM [dbo].[" & .Table_VERTEILER & "] v" & vbNewLine &

@@ -1,16 +1,4 @@
 Partial Public Class clsSettings
-    Implements IDisposable
-
-    Public Event AllowedModesChanged As AllowedModesChangedEventHandler
-
-    ''' <summary>
-    ''' Written into every template header. Templates with a higher level are not applied.
-    ''' </summary>
-    Private Const SettingsVersion As Integer = 12
-    Private intTemplateSettingsVersion As Integer
-
-    Private ValueBuffer As Collection
-    Private objCrypting As clsCryptString
 
     '------------------------------------[Reverse CustomSettings to new version]
     Private Sub ConvertMailLink(ByRef DebugMessage As String, _
@@ -666,7 +654,7 @@ Partial Public Class clsSettings
             ValueBuffer = Nothing
         End If
 
-        If NewMode <> clsConnector.ConnectorMode.OfflineMode Then
+        If NewMode <> clsConnector.ConnectorMode.InActive Then
             ValueBuffer = New Collection
         End If
 

@@ -505,7 +505,7 @@ Partial Public Class clsSettings : Implements IDisposable
                             olFolder = strKeys(intLoop).Substring(strKeys(intLoop).LastIndexOf("FLDR_") + 5)
                             ' The first included folder with syncMyContacts ends the search.
                             ' Errors leave the result False.
-                            If Val(Me.FolderEntry(olFolder, "IncludeFolder")) <> 0 AndAlso Val(Me.FolderEntry(olFolder, "cRMSyncMode")) = clsConnector.SyncMode.syncMyContacts Then
+                            If Val(Me.FolderEntry(olFolder, "IncludeFolder")) <> 0 AndAlso Val(Me.FolderEntry(olFolder, "cRMSyncMode")) = EntryRecognition.All Then
                                 retVal = True
                                 Exit For
                             End If

@@ -1128,11 +1128,16 @@ Partial Public Class clsSettings
         End Set
     End Property
 
-    Public ReadOnly Property LINK_Sub_MAINID(ByVal Index As Integer) As String
+    ''' <summary>
+    ''' Each index has its own value, e.g. Index 3 writes "LINK_Sub_MAINID3".
+    ''' </summary>
+    Public Property LINK_Sub_MAINID(ByVal Index As Integer) As String
         Get
-            ' Read-only: this class reads "LINK_Sub_MAINID" plus the index but never writes it.
             LINK_Sub_MAINID = GetRegistryValue("Database", "LINK_Sub_MAINID" & Index.ToString, "", False)
         End Get
+        Set(value As String)
+            SetRegistryValue("Database", "LINK_Sub_MAINID" & Index.ToString, value)
+        End Set
     End Property
 
 End Class

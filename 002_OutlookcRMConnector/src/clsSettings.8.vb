@@ -3,14 +3,6 @@ Imports Microsoft.Win32
 Partial Public Class clsSettings
     Implements IDisposable
 
-    ''' <summary>
-    ''' Each index has its own value, e.g. Index 3 writes "LINK_Sub_MAINID3". There is no getter.
-    ''' </summary>
-    Public WriteOnly Property LINK_Sub_MAINID(Index As Integer) As String
-        Set(value As String)
-            SetRegistryValue("Database", "LINK_Sub_MAINID" & Index.ToString, value)
-        End Set
-    End Property
     Public Property MeetingSupport As Integer
         Get
             ' The stored string is converted to Integer implicitly; "0" is the default when

@@ -12,6 +12,9 @@ Partial Public Class clsSettings
 
     Public NetworkAvailable As Boolean = False
 
+    ''' <summary>
+    ''' Written into every template header. Templates with a higher level are not applied.
+    ''' </summary>
     Private Const SettingsVersion As Integer = 12
     Private intTemplateSettingsVersion As Integer = 0
     'Key, Value
@@ -23,6 +26,12 @@ Partial Public Class clsSettings
     Private strInvalidOptionsInfo As String = String.Empty
 
     Private disposedValue As Boolean = False        ' To detect redundant calls
+
+    ' Mail dump modes (DumpMode_Net, DumpMode_Local)
+    Public Const ModeDumpNone As Integer = 0
+    Public Const ModeDumpFolder As Integer = 1
+    Public Const ModeDumpDatabase As Integer = 2
+    Public Const ModeDumpDMS As Integer = 3
 #End Region
 
 #Region "Constructor/Destructor"

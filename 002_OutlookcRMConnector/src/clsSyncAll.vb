@@ -758,7 +758,7 @@ Public Class clsSyncAll
                         ' Modes other than Tasks, ByDistribution and ByEmployee build no query, so
                         ' no Db rows are read.
                         Select Case CInt(Val(objFolderSettings.Item("cRMSyncMode")))
-                            Case EntryRecognition.Tasks
+                            Case EntryRecognition.All
 
                                 ' UNION ALL, not UNION. Two equal counts must stay two rows,
                                 ' because the count loop reads row 0 as companies and row 1 as
@@ -849,7 +849,7 @@ Public Class clsSyncAll
                             ' Entries come from the current cRM user's strTABLE_ABOS rows. Persons
                             ' are joined on the fixed column RECID_PERSONEN, while companies use
                             ' strABOS_SID_Firma.
-                            Case EntryRecognition.ByEmployee
+                            Case EntryRecognition.ByAbo
 
 
                                 strSQL_Count = "SELECT COUNT(*)" & vbCrLf &
@@ -1054,7 +1054,7 @@ Public Class clsSyncAll
             ' ByEmployee and ByDistribution match only within the rows GetcRMItems selects for
             ' those modes. Any other mode searches the whole company and person tables.
             Select Case CInt(Val(objFolderSettings.Item("cRMSyncMode")))
-                Case EntryRecognition.ByEmployee
+                Case EntryRecognition.ByAbo
 
                     ' The @CRITERIA_A and @CRITERIA_P markers are plain text that gets replaced
                     ' after the loop. They are not SQL parameters.

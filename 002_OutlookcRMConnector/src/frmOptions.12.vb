@@ -77,7 +77,7 @@ Partial Public Class frmOptions
             ' fails its test. If the second section has a blank server or database, objDb_Config
             ' stays Nothing.
             If objDb_Config IsNot Nothing AndAlso Not objDb_Config.TestConnection Then
-                If objConnector.CurrentMode <> clsConnector.DB_MODE.None Then
+                If objConnector.CurrentMode <> clsConnector.ConnectorMode.InActive Then
                     objDb_Config = objConnector.objDb
                 Else
                     objDb_Config = Nothing

@@ -143,12 +143,12 @@ Partial Public Class frmOptions
 		With objConnector.Settings
 			Select Case .AllowedModes
 				Case ConnectorModes.NetworkOnly
-					retVal = (.DumpMode_Net = FirmenDumpModes.BLOB)
+					retVal = (.DumpMode_Net = clsSettings.ModeDumpDatabase)
 				Case ConnectorModes.LocalOnly
-					retVal = (.DumpMode_Local = FirmenDumpModes.BLOB)
+					retVal = (.DumpMode_Local = clsSettings.ModeDumpDatabase)
 				Case Else
-					retVal = (.DumpMode_Net = FirmenDumpModes.BLOB OrElse
-										.DumpMode_Local = FirmenDumpModes.BLOB)
+					retVal = (.DumpMode_Net = clsSettings.ModeDumpDatabase OrElse
+										.DumpMode_Local = clsSettings.ModeDumpDatabase)
 			End Select
 		End With
 
@@ -163,12 +163,12 @@ Partial Public Class frmOptions
 		With objConnector.Settings
 			Select Case .AllowedModes
 				Case ConnectorModes.NetworkOnly
-					retVal = (.DumpMode_Net = FirmenDumpModes.FileDump)
+					retVal = (.DumpMode_Net = clsSettings.ModeDumpFolder)
 				Case ConnectorModes.LocalOnly
-					retVal = (.DumpMode_Local = FirmenDumpModes.FileDump)
+					retVal = (.DumpMode_Local = clsSettings.ModeDumpFolder)
 				Case Else
-					retVal = (.DumpMode_Net = FirmenDumpModes.FileDump OrElse
-										.DumpMode_Local = FirmenDumpModes.FileDump)
+					retVal = (.DumpMode_Net = clsSettings.ModeDumpFolder OrElse
+										.DumpMode_Local = clsSettings.ModeDumpFolder)
 			End Select
 		End With
 

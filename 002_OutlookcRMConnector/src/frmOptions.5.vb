@@ -181,13 +181,13 @@ Partial Public Class frmOptions
 
                     ' Dump
                     Select Case .DumpMode_Net
-                        Case Is = clsClassEnumerations.DumpModes.No_Dump
+                        Case Is = clsSettings.ModeDumpNone
                             rbDump_None_Net.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.File_Dump
+                        Case Is = clsSettings.ModeDumpFolder
                             rbDump_Folder_Net.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.SQL_Dump
+                        Case Is = clsSettings.ModeDumpDatabase
                             rbDump_Database_Net.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.DMS_Dump
+                        Case Is = clsSettings.ModeDumpDMS
                             rbDump_DMS_Net.Checked = True
                     End Select
                     CheckDb_Net()
@@ -221,13 +221,13 @@ Partial Public Class frmOptions
 
                     ' Dump
                     Select Case .DumpMode_Local
-                        Case Is = clsClassEnumerations.DumpModes.No_Dump
+                        Case Is = clsSettings.ModeDumpNone
                             rbDump_None_Local.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.File_Dump
+                        Case Is = clsSettings.ModeDumpFolder
                             rbDump_Folder_Local.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.SQL_Dump
+                        Case Is = clsSettings.ModeDumpDatabase
                             rbDump_Database_Local.Checked = True
-                        Case Is = clsClassEnumerations.DumpModes.DMS_Dump
+                        Case Is = clsSettings.ModeDumpDMS
                             rbDump_DMS_Local.Checked = True
                     End Select
                     CheckDb_Local()

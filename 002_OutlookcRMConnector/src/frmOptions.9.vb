@@ -44,6 +44,7 @@ Partial Public Class frmOptions
             Dim vlDirectionModel As New Infragistics.Win.ValueList
             Dim vlCategoryModel As New Infragistics.Win.ValueList
             Dim vlMailAddressModel As New Infragistics.Win.ValueList
+            Dim vlLinkModel As New Infragistics.Win.ValueList
 
             'Abrufen der verfügbaren Sprachen und eintragen in das ValueList vlLanguage
             vlLanguage.ValueListItems.Add(0, modLanguage.GetCultureString("000602"))        'english
@@ -132,6 +133,8 @@ Partial Public Class frmOptions
                     .ValueListItems.Add(0, modLanguage.GetCultureString("000057")) '] = separates Feld
                     .ValueListItems.Add(1, modLanguage.GetCultureString("000091")) '] = Feld "email" in zusammengesetzem Feldinhalt
                 End With
+                vlLinkModel.ValueListItems.Add(0, "Direkt")
+                vlLinkModel.ValueListItems.Add(1, "über Zuordnungstabelle")
 
                 If dlgWaitForOpts IsNot Nothing Then
                     dlgWaitForOpts.Percent = 8
@@ -795,7 +798,7 @@ Partial Public Class frmOptions
                     .Add(New clsPropertyGrid.PropertyGridEntry("KOMM_AnzahlAnhaenge", strCultureKey, modLanguage.GetCultureString("001072"), objConnector.Settings.KOMM_AnzahlAnhaenge, "DropDown", vlKommFields, "ANZAHL_ANHAENGE", "", modLanguage.GetCultureString("001073")))
 
                     'NEU 2080325
-                    bolDirection_isEnabled = (objConnector.Settings.MeetingSupport = enumMeetingSupport.without_invitatoin_information)
+                    bolDirection_isEnabled = (objConnector.Settings.MeetingSupport = 0)
 
                     .Add(New clsPropertyGrid.PropertyGridEntry("KOMM_Tn_Erf", strCultureKey, modLanguage.GetCultureString("000943"), objConnector.Settings.KOMM_Tn_Erf, "DropDown", vlKommFields, "OL_TN_ERF", "", modLanguage.GetCultureString("000944"), bolDirection_isEnabled, , False))
                     .Add(New clsPropertyGrid.PropertyGridEntry("KOMM_Tn_Opt", strCultureKey, modLanguage.GetCultureString("000945"), objConnector.Settings.KOMM_Tn_Opt, "DropDown", vlKommFields, "OL_TN_OPT", "", modLanguage.GetCultureString("000946"), bolDirection_isEnabled, , False))
@@ -876,7 +879,7 @@ Partial Public Class frmOptions
 
                             'XID
                             'Sub
-                            bolDirection_isEnabled = IIf(objConnector.Settings.KOMM_SID_Link(i).Length = 0, True, (objConnector.Settings.LINK_Model(i) = enumVerknuepfungsModel.main_col_rec))
+                            bolDirection_isEnabled = IIf(objConnector.Settings.KOMM_SID_Link(i).Length = 0, True, (objConnector.Settings.LINK_Model(i) = 0))
                             .Add(New clsPropertyGrid.PropertyGridEntry("cRM_LinkSubView" & li_str, strCultureKey, modLanguage.GetCultureString("000994"), objConnector.Settings.cRM_LinkSubView(i), "DropDown", vlcRMViews, "", "", modLanguage.GetCultureString("000995"), bolDirection_isEnabled, , True))
                             .Add(New clsPropertyGrid.PropertyGridEntry("LINK_Sub_Table" & li_str, strCultureKey, modLanguage.GetCultureString("000996"), objConnector.Settings.LINK_Sub_Table(i), "DropDown", vlDbTables, "", "", modLanguage.GetCultureString("000997"), bolDirection_isEnabled, , True))
                             .Add(New clsPropertyGrid.PropertyGridEntry("LINK_Sub_ID" & li_str, strCultureKey, "ID", objConnector.Settings.LINK_Sub_ID(i), "DropDown", vlLinkSubFields(i), "", "", modLanguage.GetCultureString("000998"), bolDirection_isEnabled, , True))

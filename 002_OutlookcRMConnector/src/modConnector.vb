@@ -13,6 +13,12 @@ Module modConnector
 
     Public Const olPublicFoldersAllPublicFolders As Integer = 18
 
+    ' Message levels of clsSyncAppts
+    Public Const MSGLEVEL_INFO As UNI_Logger.Log.UNILOG_MSGLEVEL = UNI_Logger.Log.UNILOG_MSGLEVEL.Info
+    Public Const MSGLEVEL_MINOR As UNI_Logger.Log.UNILOG_MSGLEVEL = UNI_Logger.Log.UNILOG_MSGLEVEL.Detail
+    Public Const MSGLEVEL_MAJOR As UNI_Logger.Log.UNILOG_MSGLEVEL = UNI_Logger.Log.UNILOG_MSGLEVEL.Warning
+    Public Const MSGLEVEL_DETAILED As UNI_Logger.Log.UNILOG_MSGLEVEL = UNI_Logger.Log.UNILOG_MSGLEVEL.Detail
+
     Public Enum DbObjectState
         Missing = -2
         Skip = -1
@@ -106,6 +112,14 @@ Module modConnector
         BasicSync = 5       'The itemis selected for basic synchronization. If an entry has to be added Or Then Outlook, this has To be done
         AboDeleted = 6      'The abo, that triggered synchronization has been deleted
         DistributionDeleted = 7      'The distribution has been deleted
+    End Enum
+
+    ' Settings.Db_RightsFunction: 2 keeps only the rows the rights function returns, 3 leaves them out
+    Public Enum enumRightsFunction
+        disabled = 0
+        function_active = 1
+        RightsFunction = 2
+        InListOperator = 3
     End Enum
 
 #End Region
