@@ -65,7 +65,7 @@ Partial Public Class ADXOlForm_MailAssignment
     Friend WithEvents uddbSearch As Infragistics.Win.Misc.UltraDropDownButton
     Friend WithEvents GroupBox1 As GroupBox
     Friend WithEvents btnLoad As Button
-    Friend WithEvents Timer1 As Timer
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
 
 #Region "Globals"
 

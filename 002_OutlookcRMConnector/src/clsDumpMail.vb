@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
-Imports MAPIFolder = Outlook.MAPIFolder
-Imports UserProperty = Outlook.UserProperty
+Imports MAPIFolder = Microsoft.Office.Interop.Outlook.MAPIFolder
+Imports UserProperty = Microsoft.Office.Interop.Outlook.UserProperty
 
 ''' <summary>
 ''' Files one Outlook mail into the CRM. Use one instance per mail, because SaveIndex, intEmployees,

@@ -885,7 +885,7 @@ Partial Public Class clsPropPage_Contacts
                     cn.DisConnect()
                 End If
             Else
-                objLogger.Write("objDbTemp is Nothing!", LOGLEVEL_ERROR, Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString)
+                objLogger.Write("objDbTemp is Nothing!", UNI_Logger.Log.UNILOG_MSGLEVEL.LOGLEVEL_ERROR, Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString)
             End If
 
         Catch ex As Exception

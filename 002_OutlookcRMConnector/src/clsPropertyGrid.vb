@@ -261,7 +261,7 @@ Public Class clsPropertyGrid
     ''' Default Value, ob ein Eintrag verborgen ist oder nicht 
     ''' </summary>
     ''' <param name="ID">ID der Eigenschaft</param>
-    Default Public Property Hidden(ByVal ID As String) As Boolean
+    Default Public Property Item(ByVal ID As String) As Boolean
         Get
             ' An ID that is not found counts as hidden, because the default stays True.
             Dim bolReturn As Boolean = True

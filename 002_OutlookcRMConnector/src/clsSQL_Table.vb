@@ -636,7 +636,7 @@ Public Class clsSQL_Table
     ''' Empty fields come back as DBNull.Value; Nothing means the row or column was not found or
     ''' reading failed, as for a row marked Deleted.
     ''' </summary>
-    Default Public Property Field(ByVal Row As Integer, ByVal Column As Object) As Object
+    Default Public Property Item(ByVal Row As Integer, ByVal Column As Object) As Object
         Get
             Try
                 With objDatabase.Tables(Name)

@@ -7,13 +7,13 @@ Partial Public Class clsSettings : Implements IDisposable
             Dim retVal As clsConnector.ConnectorMode
             retVal = Val(Me.GetRegistryValue("General", "LastMode", clsConnector.ConnectorMode.InActive.ToString, False))
             ' Any stored number below 0 or above PesitMode reads as InActive.
-            If retVal < 0 OrElse retVal > clsConnector.ConnectorMode.PesitMode Then retVal = clsConnector.ConnectorMode.InActive
+            If retVal < 0 OrElse retVal > clsConnector.ConnectorMode.Local Then retVal = clsConnector.ConnectorMode.InActive
             Return retVal
         End Get
         Set(value As clsConnector.ConnectorMode)
             ' When NoModeSaving is set, the new mode is dropped silently and the stored one stays.
             If modConnector.NoModeSaving = False Then
-                If value < 0 OrElse value > clsConnector.ConnectorMode.PesitMode Then value = clsConnector.ConnectorMode.InActive
+                If value < 0 OrElse value > clsConnector.ConnectorMode.Local Then value = clsConnector.ConnectorMode.InActive
                 ' The mode is stored as a number rather than a name, so the getter's Val can read
                 ' it back.
                 Me.SetRegistryValue("General", "LastMode", Val(value).ToString, False)

@@ -86,7 +86,7 @@ Public Class clscRMXMLReader
     ''' "root\settings\server". Returns an empty string when nothing matches or on error,
     ''' including when DOM is Nothing.
     ''' </summary>
-    Default ReadOnly Property GetItemValue(ByVal XMLPath As String) As String
+    Default ReadOnly Property Item(ByVal XMLPath As String) As String
         Get
             Dim objItem As Object
             Dim loopItem As Integer

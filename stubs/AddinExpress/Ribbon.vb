@@ -110,6 +110,10 @@ Namespace AddinExpress.MSO
             MyBase.New(container)
         End Sub
         Public ReadOnly Property Controls As New ADXRibbonControls
+        ''' <summary>Every tab shows at once here: activating one makes sure it shows.</summary>
+        Public Sub Activate()
+            Visible = True
+        End Sub
     End Class
 
     Public Class ADXRibbonGroup
