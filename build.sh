@@ -4,16 +4,21 @@
 #        ./build.sh --no-test  build only
 set -uo pipefail
 cd "$(dirname "$0")"
-dotnet build build.proj -nologo -v:q -p:Configuration=Debug || exit 1
+flock /tmp/outlookcrm-build.lock dotnet build build.proj -nologo -v:q -p:Configuration=Debug || exit 1
 [ "${1:-}" = "--no-test" ] && exit 0
 
 . ./env.sh
 install_languages
+# the SQL Server stand-in on PostgreSQL, for the tests that reach the cRM database
+stubs/SqlServer/start-postgres.sh >/dev/null || exit 1
+(cd stubs/SqlServer && exec mono bin/Debug/net48/SqlServer.exe >/tmp/sqlstandin.log 2>&1) & SQLPID=$!
+for i in $(seq 1 120); do (exec 3<>/dev/tcp/127.0.0.1/${SQLSTANDIN_PORT:-14330}) 2>/dev/null && break; sleep 0.5; done
 OUT=tests/bin/Debug/net48
 RUN=(mono "$(cat "$OUT/runner.path")" "$OUT/Tests.dll" -noappdomain -parallel none -xml "$OUT/results.xml" "$@")
 rm -f "$OUT/results.xml"
 if [ -n "${DISPLAY:-}" ]; then "${RUN[@]}"; else xvfb-run -a "${RUN[@]}"; fi
 rc=$?
+kill $SQLPID 2>/dev/null; stubs/SqlServer/start-postgres.sh stop >/dev/null
 # the totals as a line of their own: 'N passed, N failed'
 if [ -f "$OUT/results.xml" ]; then
   total=$(grep -o '<assembly [^>]*' "$OUT/results.xml" | grep -o ' total="[0-9]*"' | grep -o '[0-9]*')
