@@ -38,6 +38,44 @@ Friend Module TestHost
         End With
     End Sub
 
+    ''' <summary>The controls below Root (a window) that fit.</summary>
+    Public Function FindControls(Of T As Control)(Root As Control, Optional Fits As Func(Of T, Boolean) = Nothing) As List(Of T)
+        Dim lst As New List(Of T)
+        For Each ctl As Control In Root.Controls
+            If TypeOf ctl Is T AndAlso (Fits Is Nothing OrElse Fits(DirectCast(ctl, T))) Then lst.Add(DirectCast(ctl, T))
+            lst.AddRange(FindControls(Of T)(ctl, Fits))
+        Next
+        Return lst
+    End Function
+
+    ''' <summary>A user's click on the ribbon button with this caption in the window.</summary>
+    Public Sub ClickButton(Window As Form, Caption As String)
+        FindControls(Of Button)(Window, Function(b) b.Text = Caption).Single.PerformClick()
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>A user's pick of the work mode in the ribbon's drop-down: its caption, as the ribbon shows it
+    ''' (000046 inactive, 000045 network, 000044 local).</summary>
+    Public Sub PickMode(Addin As AddinModule, Mode As clsConnector.ConnectorMode)
+        Dim strCaption As String = GetCultureString({"000046", "000045", "000044"}(Mode))
+        Dim cbo As ComboBox = FindControls(Of ComboBox)(Addin.OutlookApp.ActiveExplorer().Window).First
+        cbo.SelectedIndex = cbo.Items.IndexOf(strCaption)
+        GetType(ComboBox).GetMethod("OnSelectionChangeCommitted", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(cbo, {EventArgs.Empty})
+        Application.DoEvents()
+    End Sub
+
+    ''' <summary>Starts the add-in on a database of the SQL Server stand-in in network mode, as a new user
+    ''' does: settings, mode picked in the ribbon, the program's questions answered Yes (it creates its
+    ''' tables and writes its own trial licence).</summary>
+    Public Function StartActive(Database As String, Optional StorePath As String = Nothing) As AddinModule
+        Dim addin As AddinModule = StartAddin(StorePath)
+        UseNetworkDb(Database)
+        Using New DialogAnswerer(DialogResult.Yes)
+            PickMode(addin, clsConnector.ConnectorMode.Network)
+        End Using
+        Return addin
+    End Function
+
     ''' <summary>Runs the UI thread's messages until Done is true or the time is up.</summary>
     Public Function WaitFor(Done As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
         Dim dtEnd As Date = Now.AddSeconds(Seconds)

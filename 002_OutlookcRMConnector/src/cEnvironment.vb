@@ -446,7 +446,7 @@ Public Class clscRM_Environment
         ' Looking up an unknown key in a VB Collection throws rather than returning Nothing.
         Dim objTH As System.Threading.Thread = ProjectWatchDogThreads(Key)
         If Not objTH Is Nothing Then
-            Do While Not (objTH.ThreadState = Threading.ThreadState.Aborted OrElse objTH.ThreadState = Threading.ThreadState.Stopped OrElse objTH.ThreadState = Threading.ThreadState.Unstarted)
+            Do While Not ((objTH.ThreadState And Threading.ThreadState.Aborted) <> 0 OrElse (objTH.ThreadState And Threading.ThreadState.Stopped) <> 0 OrElse (objTH.ThreadState And Threading.ThreadState.Unstarted) <> 0)
                 objTH.Priority = System.Threading.ThreadPriority.Normal
                 objTH.Abort()
                 ' Each attempt waits at most one second before the state is checked again.
@@ -466,7 +466,7 @@ Public Class clscRM_Environment
     Public Sub StopWatching(ByVal Index As Integer)
         Dim objTH As System.Threading.Thread = ProjectWatchDogThreads(Index)
         If Not objTH Is Nothing Then
-            Do While Not (objTH.ThreadState = Threading.ThreadState.Aborted OrElse objTH.ThreadState = Threading.ThreadState.Stopped OrElse objTH.ThreadState = Threading.ThreadState.Unstarted)
+            Do While Not ((objTH.ThreadState And Threading.ThreadState.Aborted) <> 0 OrElse (objTH.ThreadState And Threading.ThreadState.Stopped) <> 0 OrElse (objTH.ThreadState And Threading.ThreadState.Unstarted) <> 0)
                 objTH.Priority = System.Threading.ThreadPriority.Normal
                 objTH.Abort()
                 objTH.Join(1000)

@@ -1420,9 +1420,9 @@ Public Class clsDb_SQL
         Dim objTWDThread As Threading.Thread
         objTWDThread = CType(TableWatchDogThreads(Key), Threading.Thread)
         If objTWDThread IsNot Nothing Then
-            While objTWDThread.ThreadState <> Threading.ThreadState.Aborted AndAlso _
-                  objTWDThread.ThreadState <> Threading.ThreadState.Stopped AndAlso _
-                  objTWDThread.ThreadState <> Threading.ThreadState.Unstarted
+            While (objTWDThread.ThreadState And Threading.ThreadState.Aborted) = 0 AndAlso _
+                  (objTWDThread.ThreadState And Threading.ThreadState.Stopped) = 0 AndAlso _
+                  (objTWDThread.ThreadState And Threading.ThreadState.Unstarted) = 0
                 objTWDThread.Priority = Threading.ThreadPriority.Normal
                 objTWDThread.Abort()
                 objTWDThread.Join(1000)
@@ -1439,9 +1439,9 @@ Public Class clsDb_SQL
         Dim objTWDThread As Threading.Thread
         objTWDThread = CType(TableWatchDogThreads(Index), Threading.Thread)
         If objTWDThread IsNot Nothing Then
-            While objTWDThread.ThreadState <> Threading.ThreadState.Aborted AndAlso _
-                  objTWDThread.ThreadState <> Threading.ThreadState.Stopped AndAlso _
-                  objTWDThread.ThreadState <> Threading.ThreadState.Unstarted
+            While (objTWDThread.ThreadState And Threading.ThreadState.Aborted) = 0 AndAlso _
+                  (objTWDThread.ThreadState And Threading.ThreadState.Stopped) = 0 AndAlso _
+                  (objTWDThread.ThreadState And Threading.ThreadState.Unstarted) = 0
                 objTWDThread.Priority = Threading.ThreadPriority.Normal
                 objTWDThread.Abort()
                 objTWDThread.Join(1000)

@@ -243,9 +243,9 @@ Public Class clsDb_UNI
     If Not objDbTracerThread Is Nothing Then
       ' Abort is repeated, with up to 1000 ms Join each time, until the thread reaches a final
       ' state.
-      While objDbTracerThread.ThreadState <> Threading.ThreadState.Aborted AndAlso
-            objDbTracerThread.ThreadState <> Threading.ThreadState.Stopped AndAlso
-            objDbTracerThread.ThreadState <> Threading.ThreadState.Unstarted
+      While (objDbTracerThread.ThreadState And Threading.ThreadState.Aborted) = 0 AndAlso
+            (objDbTracerThread.ThreadState And Threading.ThreadState.Stopped) = 0 AndAlso
+            (objDbTracerThread.ThreadState And Threading.ThreadState.Unstarted) = 0
 
         bolStopping = True
         objDbTracerThread.Priority = Threading.ThreadPriority.Normal

@@ -97,7 +97,7 @@ Public Class clsEventBuffer
     Public Sub StopProcessing()
 
         If Not thrdEventTracer Is Nothing Then
-            Do Until thrdEventTracer.ThreadState = ThreadState.Aborted OrElse thrdEventTracer.ThreadState = ThreadState.Stopped OrElse thrdEventTracer.ThreadState = ThreadState.Unstarted
+            Do Until (thrdEventTracer.ThreadState And ThreadState.Aborted) <> 0 OrElse (thrdEventTracer.ThreadState And ThreadState.Stopped) <> 0 OrElse (thrdEventTracer.ThreadState And ThreadState.Unstarted) <> 0
                 StopEventWorker = True
                 ' Raised from BelowNormal so the worker gets CPU time to unwind the abort while
                 ' the caller waits.
