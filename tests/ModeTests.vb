@@ -7,7 +7,7 @@ Public Class ModeTests
         Assert.Equal(clsConnector.ConnectorMode.Network, objConnector.CurrentMode)
         PickMode(addin, clsConnector.ConnectorMode.InActive)
         Assert.Equal(clsConnector.ConnectorMode.InActive, objConnector.CurrentMode)
-        addin.OutlookApp.ActiveExplorer().Window.Close()
+        CloseOutlook(addin)
     End Sub
 
 End Class

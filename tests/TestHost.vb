@@ -19,6 +19,8 @@ Friend Module TestHost
 
     ''' <summary>Opens the store, creates AddinModule by its ProgId and connects it.</summary>
     Public Function StartAddin(Optional StorePath As String = Nothing) As AddinModule
+        ' each Outlook start is a new process: the add-in's shutdown disposed the logger of the last one
+        If objLogger Is Nothing Then objLogger = New UNI_Logger.Log
         Dim app As New Outlook.Application(If(StorePath, NewStorePath()))
         Dim addin As ADXAddinModule = Host.Program.CreateAddin(GetType(AddinModule).Assembly.Location, Host.Program.AddinProgId)
         addin.ConnectTo(app)
@@ -26,6 +28,12 @@ Friend Module TestHost
         Application.DoEvents()
         Return DirectCast(addin, AddinModule)
     End Function
+
+    ''' <summary>Closes the explorer as the user does: Outlook quits, the add-in shuts down.</summary>
+    Public Sub CloseOutlook(Addin As AddinModule)
+        Addin.OutlookApp.ActiveExplorer().Window.Close()
+        Application.DoEvents()
+    End Sub
 
     ''' <summary>Points the network mode at a database of the SQL Server stand-in, as the options dialog does.</summary>
     Public Sub UseNetworkDb(Database As String)
