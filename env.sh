@@ -9,7 +9,7 @@ if ! locale -a 2>/dev/null | grep -qi '^de_DE\.utf-\?8$'; then
   export LOCPATH=/tmp/locale
   [ -d "$LOCPATH/de_DE.UTF-8" ] || { mkdir -p "$LOCPATH" && localedef -i de_DE -f UTF-8 "$LOCPATH/de_DE.UTF-8" 2>/dev/null; }
 fi
-export LANG=de_DE.UTF-8 LC_ALL=de_DE.UTF-8
+{ export LANG=de_DE.UTF-8 LC_ALL=de_DE.UTF-8; } 2>/dev/null
 install_languages() {
   local dir=/usr/share/WELROTRA/Outlook_cRMConnector/Resources
   mkdir -p "$dir" 2>/dev/null && [ -w "$dir" ] || dir=$HOME

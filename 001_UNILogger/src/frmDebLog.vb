@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Windows.Forms
 
 ''' <summary>
 ''' Log-Viewer: zeigt in Karteikarte Quick die Infos des Aufrufers und in Karteikarte Log die

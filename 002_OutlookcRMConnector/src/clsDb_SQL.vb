@@ -308,7 +308,7 @@ Public Class clsDb_SQL
                     LastError = "clsDb_SQL.ListDatabases, Fehler: " & ex.Message
                     objLogger.Write(ex,, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Finally
-                    dtT.Dispose()
+                    If dtT IsNot Nothing Then dtT.Dispose()
                     objConnection.DisConnect()
                 End Try
             End If
@@ -341,7 +341,7 @@ Public Class clsDb_SQL
                     LastError = "clsDb_SQL.ListTables, Fehler: " & ex.Message
                     objLogger.Write(ex,,Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Finally
-                    dtT.Dispose()
+                    If dtT IsNot Nothing Then dtT.Dispose()
                     objConnection.DisConnect()
                 End Try
             End If
@@ -374,7 +374,7 @@ Public Class clsDb_SQL
                     LastError = "clsDb_SQL.ListProcedures, Fehler: " & ex.Message
                     objLogger.Write(ex,,Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Finally
-                    dtT.Dispose()
+                    If dtT IsNot Nothing Then dtT.Dispose()
                     objConnection.DisConnect()
                 End Try
             End If
@@ -407,7 +407,7 @@ Public Class clsDb_SQL
                     LastError = "clsDb_SQL.ListViews, Fehler: " & ex.Message
                     objLogger.Write(ex,,Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Finally
-                    dtT.Dispose()
+                    If dtT IsNot Nothing Then dtT.Dispose()
                     objConnection.DisConnect()
                 End Try
             End If
@@ -456,7 +456,7 @@ Public Class clsDb_SQL
                     LastError = "clsDb_SQL.ListFields, Fehler: " & ex.Message
                     objLogger.Write(ex,,Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Finally
-                    dtT.Dispose()
+                    If dtT IsNot Nothing Then dtT.Dispose()
                     objConnection.DisConnect()
                 End Try
             End If
@@ -513,7 +513,7 @@ Public Class clsDb_SQL
                         LastError = "clsDb_SQL.ListFields_Dic, Fehler: " & ex.Message
                         objLogger.Write(ex,, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                     Finally
-                        dtT.Dispose()
+                        If dtT IsNot Nothing Then dtT.Dispose()
                         dtT = Nothing
                         objConnection.DisConnect()
                     End Try
