@@ -9,6 +9,8 @@ flock /tmp/outlookcrm-build.lock dotnet build build.proj -nologo -v:q -p:Configu
 
 . ./env.sh
 install_languages
+# the tests start as a new user: a home of their own, with an empty registry (Mono keeps it there)
+export HOME=$(mktemp -d /tmp/outlookcrm-home.XXXX)
 # the SQL Server stand-in on PostgreSQL, for the tests that reach the cRM database
 stubs/SqlServer/start-postgres.sh >/dev/null || exit 1
 (cd stubs/SqlServer && exec mono bin/Debug/net48/SqlServer.exe >/tmp/sqlstandin.log 2>&1) & SQLPID=$!

@@ -3,6 +3,10 @@ Imports AddinExpress.MSO
 ''' <summary>Job 1: the add-in loaded by the host example, started and shut down.</summary>
 Public Class StartTests
 
+    Public Sub New()
+        NewProcess()
+    End Sub
+
     <Fact>
     Public Sub Start_InitializesConnectorAndRibbon_QuitTerminates()
         Dim addin As AddinModule = StartAddin()
@@ -20,6 +24,24 @@ Public Class StartTests
         wnd.Close()
         Application.DoEvents()
         Assert.Null(addin.HostApplication)
+    End Sub
+
+    ''' <summary>An error in one of the add-in's handlers reaches the framework's OnError, which logs it
+    ''' (here: the colour scheme's style file held open by another program).</summary>
+    <Fact>
+    Public Sub HandlerError_ReachesOnError_Logged()
+        Dim addin As AddinModule = StartAddin()
+        Dim strStyle As String = Path.Combine(App_CommonPath(AppDataPath.Styles), "Office2010Black.isl")
+        Dim intLog As Integer = LogLength()
+        Try
+            Using New FileStream(strStyle, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
+                addin.ChangeOfficeColorScheme(OfficeColorScheme.Black)
+            End Using
+            WaitForLog("AddinModule.AddinModule_OnError°|°Fehler°|°Sharing violation", intLog)
+        Finally
+            File.Delete(strStyle)
+            CloseInactive(addin)
+        End Try
     End Sub
 
     Private Function AllTexts(ctl As Control) As IEnumerable(Of String)

@@ -117,7 +117,13 @@ Friend Class DialogAnswerer
     End Sub
 
     Private Sub Tick(state As Object)
-        For Each frm As Form In Application.OpenForms.Cast(Of Form).ToArray
+        Dim aryForms As Form()
+        Try
+            aryForms = Application.OpenForms.Cast(Of Form).ToArray
+        Catch
+            Return ' the list changed meanwhile: next tick
+        End Try
+        For Each frm As Form In aryForms
             Try
                 If Not frm.Modal OrElse frm.Tag Is Me Then Continue For
                 frm.Tag = Me

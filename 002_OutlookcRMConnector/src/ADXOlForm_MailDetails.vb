@@ -269,7 +269,7 @@ Public Class ADXOlForm_MailDetails
                             Dim strName_Pers As String = IsNullOrNothing(.ResultSet.Item(7), "").ToString().Trim()
                             ' lstMailDumps gets one entry per result row, even when its grid rows
                             ' are skipped as duplicates.
-                            lstMailDumps.Add(New clsMailDumpInfo(strSID_KOMM, strSID_PERS, strSID_CMPY, strSID_USER, strBetreff, strName_Cmpy, "", strName_Pers, "", "", "", ""))
+                            lstMailDumps.Add(New clsMailDumpInfo(strSID_KOMM, strBetreff, strSID_CMPY, strSID_PERS, strSID_USER, strName_Cmpy, "", strName_Pers, "", "", "", ""))
                             ' Rows are deduplicated by "SID#Table" across all result rows. A
                             ' person or company shared by two communications appears only once,
                             ' under the first communication's group.

@@ -767,7 +767,7 @@ Public Class AddinModule
 	''' <param name="e">Error event arguments</param>
 	Private Sub AddinModule_OnError(e As AddinExpress.MSO.ADXErrorEventArgs) Handles Me.OnError
 
-		objLogger.Write(e.ADXError.Message & IIf(Not e.ADXError.InnerException Is Nothing AndAlso e.ADXError.InnerException.Message.Length > 0, ", Inner Exception: " & e.ADXError.InnerException.Message, ""), UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_MSGLEVELERROR, _
+		objLogger.Write(e.ADXError.Message & If(Not e.ADXError.InnerException Is Nothing AndAlso e.ADXError.InnerException.Message.Length > 0, ", Inner Exception: " & e.ADXError.InnerException.Message, ""), UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_MSGLEVELERROR, _
 									System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
 
 	End Sub
@@ -952,7 +952,7 @@ Public Class AddinModule
 	''' </summary>
 	Public Function GetColorScheme() As String
 		Dim strResult As String = String.Empty
-		Dim strFolder As String = App_CommonPath(AppDataPath.Styles)
+		Dim strFolder As String = App_CommonPath(AppDataPath.Styles) & IO.Path.DirectorySeparatorChar
 		' An empty result means no style is loaded. Without a styles folder, ThemeBackColor keeps
 		' its previous value.
 		If strFolder.Length = 0 Then Return strResult

@@ -53,7 +53,7 @@ Public Class Installer
     Private ReadOnly Property InstallDirectory() As String
         Get
             Dim exePath = Me.Context.Parameters.Item("assemblypath")
-            Dim directoryPath = exePath.Substring(0, exePath.LastIndexOf("\"))
+            Dim directoryPath = exePath.Substring(0, exePath.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
             If Not directoryPath.EndsWith("\") Then
                 directoryPath += "\"

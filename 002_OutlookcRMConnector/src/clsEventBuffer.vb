@@ -540,7 +540,7 @@ Public Class clsEventBuffer
                                             ' Only a deleted folder with the marker "FOLDER"
                                             ' re-checks folders. Other folder events count as
                                             ' done.
-                                            If Val(strSplit(2)) = 3 AndAlso strSplit(3) = "FOLDER" Then
+                                            If Val(strSplit(2)) = 3 AndAlso strSplit(3).ToUpper = "FOLDER" Then
                                                 'Deleted outlook folder
                                                 objLogger.Write("Processing deleted Outlook folder...", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_DEBUG_INFO, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                                                 objConnector.Settings.OL_CheckFolders()

@@ -208,8 +208,7 @@ Partial Public Class clsSettings
             ' Only sections starting with "FLDR_" fall back to a template, found by matching
             ' FolderType and FolderName.
             If SectionName.StartsWith("FLDR_") Then
-                SectionName = Me.GetTemplateFolderName(SectionName)
-                TemplateValue = Me.GetWinRegistryValue("Template", SectionName, KeyName)
+                TemplateValue = Me.GetWinRegistryValue("Template", Me.GetTemplateFolderName(SectionName), KeyName)
             End If
 
             If (CurrUserValue IsNot Nothing) AndAlso (CurrUserValue.Length > 0) Then
@@ -224,7 +223,7 @@ Partial Public Class clsSettings
                 BufferReturn = DefaultValue
             End If
 
-            ' Caches the value under SectionName as it stands here, after any change made above.
+            ' Caches the value under the section it was asked for (not the template's name).
             ValueBuffer_Set(SectionName, KeyName, BufferReturn)
         End If
 
@@ -264,6 +263,13 @@ Partial Public Class clsSettings
                 pKey = Registry.CurrentUser.OpenSubKey("Software\WELROTRA\" & My.Application.Info.ProductName & "\" & Section & IIf(SubPath.Length > 0, "\" & SubPath, ""))
                 If (Not pKey Is Nothing) Then
                     KeyNames = pKey.GetSubKeyNames()
+                    ' Mono's registry gives subkey names back in lower case; the folder sections are
+                    ' FLDR_ and an EntryID in upper-case hex, as written.
+                    For i As Integer = 0 To KeyNames.Length - 1
+                        If KeyNames(i).StartsWith("fldr_", StringComparison.Ordinal) Then
+                            KeyNames(i) = "FLDR_" & If(System.Text.RegularExpressions.Regex.IsMatch(KeyNames(i).Substring(5), "^[0-9a-f]+$"), KeyNames(i).Substring(5).ToUpperInvariant, KeyNames(i).Substring(5))
+                        End If
+                    Next
                 End If
             Catch eR As Exception
                 KeyNames = Nothing

@@ -405,8 +405,17 @@ Public Class clsSyncAll
         If Not objProgress Is Nothing Then
             objLogger.Write("Removing progress window", UNI_Logger.Log.UNILOG_MSGLEVEL.LEVEL_DEBUG, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString)
             objProgress.ParentProcess = Nothing 'if not done -> Exit Sub in frmProgress.Frm's UnLoad Sub
-            objProgress.Close()
-            objProgress.Dispose()
+            ' The window was shown on the UI thread (forms manager); under Mono it must be closed there too,
+            ' or its X11 window lingers and blocks the UI thread later.
+            If objProgress.InvokeRequired Then
+                objProgress.Invoke(New MethodInvoker(Sub()
+                                                         objProgress.Close()
+                                                         objProgress.Dispose()
+                                                     End Sub))
+            Else
+                objProgress.Close()
+                objProgress.Dispose()
+            End If
             objProgress = Nothing
         End If
 

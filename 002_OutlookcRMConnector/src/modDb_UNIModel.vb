@@ -1291,7 +1291,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
              (.FIRM_SID.Length > 0) AndAlso _
              (.FIRM_LastUser.Length > 0) AndAlso _
              (.FIRM_Firma1.Length > 0) AndAlso _
-             (.PERS_Mail.Length > 0) Then
+             (.FIRM_Mail.Length > 0) Then
             obs = CType(modConnector.objConnector.Settings.Db_ObjectState(strName), DbObjectState)
             If (Forced) OrElse _
                (obs <> DbObjectState.Skip) Then
@@ -2202,6 +2202,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
           ' known. Their DataType is 'Contact' like the other contact events.
           If (strTABLE_Ctrl.Length > 0) AndAlso _
              (strTABLE_SYNCLOG.Length > 0) AndAlso _
+             (strTABLE_ABOS.Length > 0) AndAlso _
              (.Table_FIRMEN.Length > 0) AndAlso _
              (.Table_PERSONEN.Length > 0) Then
 

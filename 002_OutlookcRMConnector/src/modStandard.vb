@@ -247,6 +247,8 @@ Friend Module modStandard
         For intLoop = 0 To 31
             strIllegal = strIllegal & Chr(intLoop)
         Next
+        ' Unter Mono ist "/" der Verzeichnistrenner
+        strIllegal = strIllegal.Replace(IO.Path.DirectorySeparatorChar, "")
 
         If Mid(FilePath, 1, 4) = "\\?\" Then
             FilePath = Mid(FilePath, 5)

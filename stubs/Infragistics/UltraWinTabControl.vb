@@ -241,6 +241,7 @@ Namespace Infragistics.Win.UltraWinTabControl
                 Dim previous As UltraTab = _selectedTab
                 _selectedTab = value
                 If value IsNot Nothing Then _activeTab = value
+                ArrangePages()
                 PerformLayout()
                 Invalidate()
                 ' The designer code fills the tabs between BeginInit and EndInit: no events then.
@@ -294,6 +295,12 @@ Namespace Infragistics.Win.UltraWinTabControl
 
         Protected Overrides Sub OnLayout(levent As LayoutEventArgs)
             MyBase.OnLayout(levent)
+            ArrangePages()
+        End Sub
+
+        ''' <summary>Shows the selected tab's page over the client area and hides the others (also while the
+        ''' designer code holds the layout suspended).</summary>
+        Private Sub ArrangePages()
             Dim page As New Rectangle(TabPageMargins.Left, HeaderHeight + TabPageMargins.Top,
                                       Math.Max(0, Width - TabPageMargins.Left - TabPageMargins.Right),
                                       Math.Max(0, Height - HeaderHeight - TabPageMargins.Top - TabPageMargins.Bottom))

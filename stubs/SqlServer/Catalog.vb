@@ -116,6 +116,8 @@ CREATE TABLE tds.columns (object_id int REFERENCES tds.objects ON DELETE CASCADE
   type text, length int, prec int, scale int, nullable boolean, deflt text);
 CREATE TABLE tds.types (name citext PRIMARY KEY, base text, length int, nullable boolean, crdate timestamp DEFAULT localtimestamp);
 CREATE OPERATOR + (LEFTARG = text, RIGHTARG = text, FUNCTION = textcat);
+-- as in SQL Server, a (n)varchar compared with a uniqueidentifier is converted to it
+CREATE CAST (varchar AS uuid) WITH INOUT AS IMPLICIT;
 CREATE FUNCTION db_name() RETURNS citext LANGUAGE sql STABLE AS
   $$ SELECT coalesce(shobj_description(oid, 'pg_database'), datname)::citext FROM pg_database WHERE datname = current_database() $$;
 CREATE FUNCTION suser_sname(bytea DEFAULT NULL) RETURNS citext LANGUAGE sql STABLE AS

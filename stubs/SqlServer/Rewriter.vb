@@ -404,6 +404,11 @@ Namespace SqlServerStandIn
                     If i < b AndAlso toks(i).Is_(".") Then i += 1
                     Continue While
                 End If
+                ' an empty database part: FROM.[dbo].[T] (FROM .dbo.T)
+                If t.Is_(".") AndAlso i > a AndAlso {"FROM", "JOIN", "INTO", "UPDATE"}.Contains(toks(i - 1).U) Then
+                    i += 1
+                    Continue While
+                End If
                 If t.K = TK.Word AndAlso t.U = "TOP" Then
                     If nx IsNot Nothing AndAlso nx.Is_("(") Then
                         Dim c = MatchParen(toks, i + 1)
