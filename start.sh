@@ -9,7 +9,7 @@ cd "$(dirname "$0")"
 install_languages
 stubs/SqlServer/start-postgres.sh || exit 1
 (cd stubs/SqlServer && exec mono bin/Debug/net48/SqlServer.exe) & SQLPID=$!
-for i in $(seq 1 60); do (exec 3<>/dev/tcp/127.0.0.1/14330) 2>/dev/null && break; sleep 0.5; done
+for i in $(seq 1 60); do (exec 3<>/dev/tcp/127.0.0.1/${SQLSTANDIN_PORT:-14330}) 2>/dev/null && break; sleep 0.5; done
 HOST=(mono stubs/Host/bin/Debug/net48/Host.exe "${1:-$HOME/OutlookStore.xml}" 002_OutlookcRMConnector/src/bin/Debug/net48/Outlook_cRMConnector.dll)
 if [ -n "${DISPLAY:-}" ]; then "${HOST[@]}"; else xvfb-run -a "${HOST[@]}"; fi
 kill $SQLPID 2>/dev/null
