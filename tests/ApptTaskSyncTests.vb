@@ -95,20 +95,7 @@ Public Class ApptTaskSyncTests
             appt.Categories = "cRM"
             appt.Save()
             NewCrmRow(db, "Termin", "Messe")
-            Using New DialogAnswerer(Function(frm)
-                                         Threading.Thread.Sleep(500)
-                                         If frm.Text.StartsWith("Properties") Then
-                                             frm.Invoke(Sub()
-                                                            FindControls(Of TabControl)(frm).Single.SelectedIndex = 1
-                                                            Application.DoEvents()
-                                                            FindControls(Of Button)(frm, Function(b) b.Name = "btnBasicSync").Single.PerformClick()
-                                                            FindControls(Of Button)(frm, Function(b) b.Text = "OK").Single.PerformClick()
-                                                        End Sub)
-                                         End If
-                                         Return DialogResult.Yes
-                                     End Function)
-                Dim mnu As MenuStrip = FindControls(Of MenuStrip)(addin.OutlookApp.ActiveExplorer().Window).Single
-                DirectCast(mnu.Items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text.StartsWith("Folder &prop")).PerformClick()
+            Using BasicSync(addin)
                 Assert.True(WaitFor(Function() cal.Items.Cast(Of Outlook.AppointmentItem).Any(Function(a) a.Subject = "Messe"), 60))
                 Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF = 'Jahresgespräch'") = 1, 30))
             End Using
@@ -117,7 +104,173 @@ Public Class ApptTaskSyncTests
         End Try
     End Sub
 
+    ''' <summary>Job 26: an opened appointment and task linked to cRM rows (cRMSID) show the row, its contact and
+    ''' employee in their details panes; an unlinked appointment's pane stays hidden.</summary>
+    <Fact>
+    Public Sub OpenedSyncedApptAndTask_DetailsPanes()
+        Dim db As String = CrmSetup.NewDb("adet")
+        Dim addin As AddinModule = StartSync(db)
+        Try
+            Dim sidA As Guid = NewCrmRow(db, "Termin", "Kundenbesuch")
+            Dim sidT As Guid = NewCrmRow(db, "Aufgabe", "Rückruf")
+            CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET RECID_PERSONEN = (SELECT SID_PERSONEN FROM PERSONEN WHERE NAME = 'Muster')")
+            Dim appt As Object = NewLinkedItem(addin, Outlook.OlDefaultFolders.olFolderCalendar, "Kundenbesuch", sidA)
+            Dim task As Object = NewLinkedItem(addin, Outlook.OlDefaultFolders.olFolderTasks, "Rückruf", sidT)
+            Dim plain As Object = NewLinkedItem(addin, Outlook.OlDefaultFolders.olFolderCalendar, "Privat", Nothing)
+            For Each item As Object In {appt, task}
+                item.Display()
+                Application.DoEvents()
+                Dim pane As ADXOlForm_ApptDetails = FindControls(Of ADXOlForm_ApptDetails)(addin.OutlookApp.ActiveInspector().Window).Single
+                Assert.Equal(item Is task, TypeOf pane Is ADXOlForm_TaskDetails)
+                Dim rows As DataGridViewRow() = pane.grdcRMLinks.Rows.Cast(Of DataGridViewRow).ToArray
+                Assert.Equal(If(item Is appt, sidA, sidT).ToString.ToUpper, rows(0).Cells("SID").Value.ToString.ToUpper)
+                Assert.Contains(rows, Function(r) r.Cells("Name").Value.ToString.Contains("Max Muster"))
+                Assert.Contains(rows, Function(r) r.Cells("Name").Value.ToString.Contains("tester"))
+                Assert.NotEqual(AddinExpress.OL.ADXRegionState.Hidden, pane.RegionState)
+            Next
+            plain.Display()
+            Application.DoEvents()
+            Assert.Equal(AddinExpress.OL.ADXRegionState.Hidden, FindControls(Of ADXOlForm_ApptDetails)(addin.OutlookApp.ActiveInspector().Window).Single.RegionState)
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>Job 18: Cancel in the progress window stops the full comparison: it ends as aborted, the Outlook
+    ''' items after the click and the cRM's side are not queued.</summary>
+    <Fact>
+    Public Sub BasicSync_CancelStopsEarly()
+        Dim db As String = CrmSetup.NewDb("bcan")
+        Dim addin As AddinModule = StartSync(db)
+        Try
+            Dim cal As Outlook.MAPIFolder = addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+            SetUpFolder(addin, cal, "000313")
+            For i As Integer = 1 To 150
+                Dim appt As Outlook.AppointmentItem = cal.Items.Add(Outlook.OlItemType.olAppointmentItem)
+                appt.Subject = "Termin " & i
+                appt.Start = #12/28/2026 9:00:00 AM#.AddDays(i)
+                appt.End = appt.Start.AddHours(1)
+                appt.Categories = "cRM"
+                appt.Save()
+            Next
+            NewCrmRow(db, "Termin", "Messe")
+            Using d As DialogAnswerer = BasicSync(addin)
+                Dim frm As frmProgress = Nothing
+                Assert.True(WaitFor(Function()
+                                        ' the user clicks Cancel once the items are being compared (percent shown)
+                                        frm = Application.OpenForms.OfType(Of frmProgress).FirstOrDefault(Function(f) f.Visible AndAlso f.Text.EndsWith("%)"))
+                                        Return frm IsNot Nothing
+                                    End Function, 60))
+                frm.Invoke(New MethodInvoker(Sub() frm.Button1.PerformClick()))
+                Dim strAborted As String = GetCultureString("000396").Replace("@status", GetCultureString("000409"))
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(strAborted), 60))
+                Assert.True(WaitFor(Function() objEventBuffer.EventCount = 0, 90))
+            End Using
+            Assert.InRange(CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF LIKE 'Termin %'"), 1, 140)
+            Assert.DoesNotContain(cal.Items.Cast(Of Outlook.AppointmentItem), Function(a) a.Subject = "Messe")
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>Deletes in a task folder synced automatically with read and write access (000321): a task deleted
+    ''' in Outlook keeps its cRM row (DeleteTocRM off); a cRM row's delete (its sync-log row) removes the task.</summary>
+    <Fact>
+    Public Sub Deletes_OutlookKeepsRowWithoutDeleteRight_CrmDeleteRemovesTask()
+        Dim db As String = CrmSetup.NewDb("tdel")
+        Dim addin As AddinModule = StartSync(db)
+        Try
+            Dim tasks As Outlook.MAPIFolder = addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
+            SetUpFolder(addin, tasks, "000315", "000321")
+            Retrace(addin, db, "Task")
+            Dim task As Outlook.TaskItem = tasks.Items.Add(Outlook.OlItemType.olTaskItem)
+            task.Subject = "Bericht"
+            task.Categories = "cRM"
+            task.Save()
+            Assert.True(WaitFor(Function() CrmSetup.Prop(task, "cRMSID") IsNot Nothing, 30))
+            Dim sidOL As New Guid(CrmSetup.Prop(task, "cRMSID"))
+            task.Delete()
+
+            Dim sid As Guid = NewCrmRow(db, "Aufgabe", "Vom cRM")
+            LogRow(db, "Task", 1, sid)
+            Dim has As Func(Of Boolean) = Function() tasks.Items.Cast(Of Outlook.TaskItem).Any(Function(t) t.Subject = "Vom cRM")
+            Assert.True(WaitFor(has, 40))
+            ' the echoes of the new task (its saves, the row's trigger) run first: before the row goes, they would file it anew
+            Dim dtQuiet As Date = Now
+            Assert.True(WaitFor(Function()
+                                    If objEventBuffer.EventCount > 0 Then dtQuiet = Now
+                                    Return Now - dtQuiet > TimeSpan.FromSeconds(3)
+                                End Function, 40))
+            CrmSetup.Exec(db, "DELETE FROM KOMMUNIKATION WHERE SID_KOMMUNIKATION = @p0", sid)
+            LogRow(db, "Task", 3, sid)
+            Assert.True(WaitFor(Function() Not has(), 40))
+            Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE SID_KOMMUNIKATION = @p0", sidOL))
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>A cRM change of a synced appointment: where the Outlook item is newer than the row, the row takes
+    ''' Outlook's values; a newer row now another employee's removes the appointment from Outlook.</summary>
+    <Fact>
+    Public Sub CrmChange_NewerSideWins_OwnerChangeRemovesAppointment()
+        Dim db As String = CrmSetup.NewDb("conf")
+        Dim addin As AddinModule = StartSync(db)
+        Try
+            Dim cal As Outlook.MAPIFolder = addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+            SetUpFolder(addin, cal, "000313")
+            Retrace(addin, db, "Appointment")
+            Dim sid As Guid = NewCrmRow(db, "Termin", "Planung")
+            LogRow(db, "Appointment", 1, sid)
+            Dim find As Func(Of String, Outlook.AppointmentItem) = Function(s) cal.Items.Cast(Of Outlook.AppointmentItem).FirstOrDefault(Function(a) a.Subject = s)
+            Assert.True(WaitFor(Function() find("Planung") IsNot Nothing AndAlso CrmSetup.Prop(find("Planung"), "cRMSID") IsNot Nothing, 40))
+            Threading.Thread.Sleep(1000)
+            Dim appt As Outlook.AppointmentItem = find("Planung")
+            appt.Subject = "Planung neu"
+            appt.Save()
+            CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET BETREFF = 'Planung alt' WHERE SID_KOMMUNIKATION = @p0", sid)
+            LogRow(db, "Appointment", 2, sid)
+            Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE SID_KOMMUNIKATION = @p0 AND BETREFF = 'Planung neu'", sid) = 1, 40))
+
+            CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET CRMUSERNAME = 'other', LASTDAT = @p1 WHERE SID_KOMMUNIKATION = @p0", sid, Now.AddMinutes(5))
+            LogRow(db, "Appointment", 2, sid)
+            Assert.True(WaitFor(Function() find("Planung neu") Is Nothing, 40))
+            Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE SID_KOMMUNIKATION = @p0", sid))
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
 #Region "Set-up"
+
+    ''' <summary>The calendar's Properties (File menu), its cRM page's full comparison, OK; the other questions
+    ''' answered Yes until the answerer is disposed.</summary>
+    Private Shared Function BasicSync(Addin As AddinModule) As DialogAnswerer
+        Dim d As New DialogAnswerer(Function(frm)
+                                        Threading.Thread.Sleep(500)
+                                        If frm.Text.StartsWith("Properties") Then
+                                            frm.Invoke(Sub()
+                                                           FindControls(Of TabControl)(frm).Single.SelectedIndex = 1
+                                                           Application.DoEvents()
+                                                           FindControls(Of Button)(frm, Function(b) b.Name = "btnBasicSync").Single.PerformClick()
+                                                           FindControls(Of Button)(frm, Function(b) b.Text = "OK").Single.PerformClick()
+                                                       End Sub)
+                                        End If
+                                        Return DialogResult.Yes
+                                    End Function)
+        Dim mnu As MenuStrip = FindControls(Of MenuStrip)(Addin.OutlookApp.ActiveExplorer().Window).Single
+        DirectCast(mnu.Items(0), ToolStripMenuItem).DropDownItems.Cast(Of ToolStripItem).First(Function(i) i.Text.StartsWith("Folder &prop")).PerformClick()
+        Return d
+    End Function
+
+    ''' <summary>A saved appointment or task in the default folder, linked to the cRM row (user property cRMSID).</summary>
+    Private Shared Function NewLinkedItem(Addin As AddinModule, Folder As Outlook.OlDefaultFolders, Subject As String, Sid As Guid?) As Object
+        Dim item As Object = Addin.OutlookApp.Session.GetDefaultFolder(Folder).Items.Add()
+        item.Subject = Subject
+        If Sid.HasValue Then item.UserProperties.Add("cRMSID", Outlook.OlUserPropertyType.olText).Value = Sid.Value.ToString
+        item.Save()
+        Return item
+    End Function
 
     ''' <summary>Network mode on a seeded cRM with the data model from the options dialog.</summary>
     Friend Shared Function StartSync(Db As String, Optional StorePath As String = Nothing) As AddinModule
@@ -183,8 +336,8 @@ Public Class ApptTaskSyncTests
     End Sub
 
     ''' <summary>A communication row of the user (employee "tester") of the type, as the cRM program writes it.</summary>
-    Friend Shared Function NewCrmRow(Db As String, TypeName As String, Subject As String) As Guid
-        Dim sid As Guid = Guid.NewGuid
+    Friend Shared Function NewCrmRow(Db As String, TypeName As String, Subject As String, Optional Key As Guid? = Nothing) As Guid
+        Dim sid As Guid = If(Key, Guid.NewGuid)
         CrmSetup.Exec(Db, "INSERT INTO KOMMUNIKATION (SID_KOMMUNIKATION, RECID_TYP, BETREFF, BEGINN, BEGINN_STD, ENDE, ENDE_STD, CRMUSERNAME, LASTDAT) " &
                       "SELECT @p0, SID_TYP, @p1, @p2, '09:00', @p2, '10:00', 'tester', @p3 FROM TYP WHERE BEZEICHNUNG = @p4", sid, Subject, #12/21/2026#, Now, TypeName)
         Return sid

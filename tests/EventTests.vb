@@ -74,6 +74,58 @@ Public Class EventTests
         Assert.Equal({"0|3|3|F|A|sid|1", "0|4|2|F|B||1"}, eb.Events.Cast(Of String).ToArray)
     End Sub
 
+    ''' <summary>An event whose handler fails goes back to the queue with its attempt counted, MaxEventRepeats attempts
+    ''' in all: a cRM row written after the first failed attempt comes in on a retry; an event failing every
+    ''' attempt is dropped (its row, written then, is not taken).</summary>
+    <Fact>
+    Public Sub EventQueue_RetriesFailedEventUpToMaxRepeats()
+        Dim db As String = CrmSetup.NewDb("retry")
+        Dim addin As AddinModule = ApptTaskSyncTests.StartSync(db)
+        Try
+            Dim cal As Outlook.MAPIFolder = addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderCalendar)
+            Dim has As Func(Of String, Boolean) = Function(s) cal.Items.Cast(Of Outlook.AppointmentItem).Any(Function(a) a.Subject = s)
+            ApptTaskSyncTests.SetUpFolder(addin, cal, "000313")
+            objConnector.Settings.MaxEventRepeats = 10
+            ApptTaskSyncTests.Retrace(addin, db, "Appointment")
+            ' the sync-log row comes before its communication row: Db_New fails, the event is queued again
+            Dim sidA As Guid = Guid.NewGuid
+            ApptTaskSyncTests.LogRow(db, "Appointment", 1, sidA)
+            Assert.True(WaitFor(Function() Attempt(sidA) >= 2, 30))
+            ApptTaskSyncTests.NewCrmRow(db, "Termin", "Nachgereicht", sidA)
+            Assert.True(WaitFor(Function() has("Nachgereicht"), 30))
+
+            ' failing every attempt: retried up to the limit, then gone from the queue for good
+            Dim sidB As Guid = Guid.NewGuid
+            Dim intMax As Integer = 0
+            Dim dtGone As Date = Now
+            ApptTaskSyncTests.LogRow(db, "Appointment", 1, sidB)
+            Assert.True(WaitFor(Function()
+                                    Dim n As Integer = Attempt(sidB)
+                                    intMax = Math.Max(intMax, n)
+                                    If n > 0 OrElse intMax < 2 Then dtGone = Now
+                                    Return Now - dtGone > TimeSpan.FromSeconds(2)
+                                End Function, 60))
+            Assert.InRange(intMax, 2, 10)
+            ApptTaskSyncTests.NewCrmRow(db, "Termin", "Verworfen", sidB)
+            ' a later event passes every retry still queued
+            ApptTaskSyncTests.LogRow(db, "Appointment", 1, ApptTaskSyncTests.NewCrmRow(db, "Termin", "Danach"))
+            Assert.True(WaitFor(Function() has("Danach"), 30))
+            Assert.False(has("Verworfen"))
+        Finally
+            ApptTaskSyncTests.Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>The attempt of the row's queued event (its last field), 0 while none is queued.</summary>
+    Private Shared Function Attempt(Sid As Guid) As Integer
+        Try
+            Dim e As String = objEventBuffer.Events.Cast(Of String).FirstOrDefault(Function(x) x.ToUpper.Contains(Sid.ToString.ToUpper))
+            Return If(e Is Nothing, 0, CInt(e.Substring(e.LastIndexOf("|") + 1)))
+        Catch
+            Return 0
+        End Try
+    End Function
+
     ''' <summary>A dialog a worker thread opens counts as pending (brought forward on the next explorer or
     ''' inspector activation) until it is answered.</summary>
     <Fact>

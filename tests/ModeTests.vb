@@ -173,8 +173,37 @@ Friend Module JobHelpers
 
     ''' <summary>Before a test's start, what a new Outlook process of a new user has: the shutdown flag
     ''' NoModeSaving unset, no settings in the registry, no LanguageChanged handlers of earlier windows.</summary>
+    Private bolNetworkWatched As Boolean
+
+    ''' <summary>The vendor's update server as this machine has it: none, so a request fails at once on a file
+    ''' that is not there (no socket: a refused one can stall the start under Mono for its whole timeout), or a
+    ''' test's server reached through this proxy.</summary>
+    Public UpdateServer As System.Net.WebProxy
+
+    Private Class UpdateRequests
+        Implements System.Net.IWebRequestCreate
+
+        Public Function Create(Uri As Uri) As System.Net.WebRequest Implements System.Net.IWebRequestCreate.Create
+            If UpdateServer Is Nothing Then Return System.Net.WebRequest.CreateDefault(New Uri(Path.Combine(Path.GetTempPath(), "no-update-server", "currentversion.txt")))
+            Dim objRequest As System.Net.WebRequest = System.Net.WebRequest.CreateDefault(Uri)
+            objRequest.Proxy = UpdateServer
+            Return objRequest
+        End Function
+    End Class
+
+    Private Sub KeepNetworkWatch(Sender As Object, e As NetworkAvailabilityEventArgs)
+    End Sub
+
     Public Sub NewProcess()
         NoModeSaving = False
+        SqlConnection.ClearAllPools()
+        ' Mono remakes its network-change socket when the last handler goes, and a start right after a shutdown
+        ' then races the old socket's completion; a real process starts once, so one handler of this process stays
+        If Not bolNetworkWatched Then AddHandler NetworkChange.NetworkAvailabilityChanged, AddressOf KeepNetworkWatch
+        bolNetworkWatched = True
+        ' the vendor's update server: none on this machine, unless a test serves one
+        System.Net.WebRequest.RegisterPrefix("http://www.software-vendor.example/", New UpdateRequests)
+        UpdateServer = Nothing
         Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\WELROTRA", False)
         GetType(modLanguage).GetField("LanguageChangedEvent", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, Nothing)
     End Sub

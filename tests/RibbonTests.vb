@@ -61,7 +61,7 @@ Public Class RibbonTests
                               End Try
                           End Sub
                 objServer.BeginGetContext(fnServe, Nothing)
-                WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:14451")
+                UpdateServer = New WebProxy("http://127.0.0.1:14451")
                 ' the version in use: the user hears it is current
                 strServed = objVersion.Major & "." & objVersion.Minor & "." & objVersion.Build
                 Using d As New DialogAnswerer(DialogResult.OK)
@@ -77,7 +77,7 @@ Public Class RibbonTests
             End Using
             Assert.Equal("www.software-vendor.example/download/olc" & objVersion.Major & "/currentversion.txt", lstUrls.First)
         Finally
-            WebRequest.DefaultWebProxy = Nothing
+            UpdateServer = Nothing
             CloseInactive(addin)
         End Try
     End Sub

@@ -465,7 +465,7 @@ Partial Public Class ADXOlForm_MailAssignment
                                                                         ' database statement succeeded, and only when the
                                                                         ' whole name is not present yet.
                                                                         If bolHasChanged = False Then
-                                                                            If strCategories.Length > 0 Then
+                                                                            If IsNullOrNothing(objMail.Categories, "").ToString.Length > 0 Then
                                                                                 If strCategories.Contains(strListSep & strCategory & strListSep) = False Then
                                                                                     objMail.Categories += strListSep & strCategory
                                                                                 End If

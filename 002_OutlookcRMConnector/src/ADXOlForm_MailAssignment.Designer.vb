@@ -331,6 +331,7 @@ Partial Class ADXOlForm_MailAssignment
     Me.grdcRMContacts.Name = "grdcRMContacts"
     Me.grdcRMContacts.Size = New System.Drawing.Size(397, 120)
     Me.grdcRMContacts.TabIndex = 5
+    Me.grdcRMContacts.ContextMenuStrip = Me.ContactContextMenu
     UltraToolTipInfo7.ToolTipTextFormatted = resources.GetString("UltraToolTipInfo7.ToolTipTextFormatted")
     Me.UltraToolTipManager1.SetUltraToolTip(Me.grdcRMContacts, UltraToolTipInfo7)
     '
@@ -531,6 +532,7 @@ Partial Class ADXOlForm_MailAssignment
     Me.grdcRMLinks.Name = "grdcRMLinks"
     Me.grdcRMLinks.Size = New System.Drawing.Size(397, 120)
     Me.grdcRMLinks.TabIndex = 5
+    Me.grdcRMLinks.ContextMenuStrip = Me.LinksContextMenu
     UltraToolTipInfo5.ToolTipTextFormatted = resources.GetString("UltraToolTipInfo5.ToolTipTextFormatted")
     Me.UltraToolTipManager1.SetUltraToolTip(Me.grdcRMLinks, UltraToolTipInfo5)
     '

@@ -475,7 +475,8 @@ Public Class clsDumpMail
                             Dim strQuery As String = "SELECT TOP 1 [" & .KOMM_SID & "]" & vbNewLine &
                                                      "  FROM [dbo].[" & .Table_KOMMUNIKATION & "]" & vbNewLine &
                                                      " WHERE ([" & .KOMM_SID & "] IN (" & strMailSIDList & "))" & vbNewLine &
-                                                     "   AND ([" & strKomm_SID_RelTable & "] = " & objConnector.objDb.GetSQLGUID(Contact_SID) & ")"
+                                                     "   AND ([" & strKomm_SID_RelTable & "] = " & objConnector.objDb.GetSQLGUID(Contact_SID) & ")" &
+                                                     IIf(ContactTableName = .Table_FIRMEN, vbNewLine & "   AND ([" & .KOMM_SID_Pers & "] IS NULL)", "")
                             ' A hit means this contact already owns one of the mail's records.
                             ' Nothing new is written, and that record's SID is returned.
                             strMail_cRMSID = objConnector.objDb.GetSingleValue(strQuery, "").ToString()

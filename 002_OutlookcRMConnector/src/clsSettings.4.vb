@@ -604,7 +604,7 @@ Partial Public Class clsSettings
                 For KeyIndex = DbKeys.GetLowerBound(0) To DbKeys.GetUpperBound(0)
                     Select Case DbKeys(KeyIndex)
                         Case "LocalAuthMode", "LocalDb", "LocalPW", "LocalServer", "LocalUser", _
-                                "NetworkAuthMode", "NetworkDb", "NetworkServer"
+                                "NetworkAuthMode", "NetworkDb", "NetworkServer", "NetworkUser", "NetworkPW"
                             'data to overWrite the local settings
                         Case Else
                             DelWinRegistryKey("User", "Database", DbKeys(KeyIndex))

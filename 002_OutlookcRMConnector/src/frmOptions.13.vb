@@ -284,13 +284,13 @@ Partial Public Class frmOptions
 						' ValueChanged handler one by one in the same order, so its follow-up runs
 						' for these changes too.
 						With objPropertyGrid
-							.SetValue("MailAddressModel", GetCultureString("000608"))
+							.SetValue("MailAddressModel", 1)
 							.SetValue("Table_MAILADDRESSES", "MAILADRESSEN")
 							.SetValue("MAILADDRESSES_SrcTable", "TABELLE")
 							.SetValue("MAILADDRESSES_SrcSID", "SID")
 							.SetValue("MAILADDRESSES_Mail", "EMAIL")
 
-							objPropertyGrid_ValueChanged("MailAddressModel", GetCultureString("000608"))
+							objPropertyGrid_ValueChanged("MailAddressModel", 1)
 							objPropertyGrid_ValueChanged("Table_MAILADDRESSES", "MAILADRESSEN")
 							objPropertyGrid_ValueChanged("MAILADDRESSES_SrcTable", "TABELLE")
 							objPropertyGrid_ValueChanged("MAILADDRESSES_SrcSID", "SID")

@@ -24,7 +24,7 @@ Namespace SqlServerStandIn
 
         Public Function PgConnString(db As String) As String
             Return "Host=" & Settings.Item("PgHost") & ";Port=" & Settings.Item("PgPort") & ";Username=" & Settings.Item("PgUser") &
-                   ";Password=" & Settings.Item("PgPassword") & ";Database=" & db & ";Enlist=false;Max Auto Prepare=0"
+                   ";Password=" & Settings.Item("PgPassword") & ";Database=" & db & ";Enlist=false;Max Auto Prepare=0;Pooling=false"
         End Function
 
         ''' <summary>Creates the PostgreSQL database for a SQL Server database the first time it is named:

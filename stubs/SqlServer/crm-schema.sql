@@ -82,17 +82,6 @@ CREATE TABLE [dbo].[PERSONENÄNDERUNGEN] (
   [NEUER_WERT] nvarchar(max) NULL, [ÄNDERUNGSGRUND] nvarchar(255) NULL, [HERKUNFT] nvarchar(50) NULL)
 GO
 
-CREATE VIEW [dbo].[MAILADRESSEN] AS
-SELECT 'FIRMEN' AS [TABELLE], CAST([SID_FIRMEN] AS nvarchar(40)) AS [SID], [EMAIL1] AS [EMAIL]
-  FROM [dbo].[FIRMEN] WHERE (ISNULL([EMAIL1], '') <> '')
-UNION
-SELECT 'PERSONEN' AS [TABELLE], CAST([SID_PERSONEN] AS nvarchar(40)) AS [SID], [EMAIL1] AS [EMAIL]
-  FROM [dbo].[PERSONEN] WHERE (ISNULL([EMAIL1], '') <> '')
-UNION
-SELECT 'MITARBEITER' AS [TABELLE], CAST([SID_MITARBEITER] AS nvarchar(40)) AS [SID], [EMAIL1] AS [EMAIL]
-  FROM [dbo].[MITARBEITER] WHERE (ISNULL([EMAIL1], '') <> '')
-GO
-
 INSERT INTO [dbo].[TYP] ([BEZEICHNUNG]) VALUES (N'Mail'), (N'Termin'), (N'Aufgabe'), (N'Telefonat'), (N'Notiz')
 INSERT INTO [dbo].[RICHTUNGEN] ([BEZEICHNUNG]) VALUES (N'eingehend'), (N'ausgehend'), (N'intern')
 INSERT INTO [dbo].[LAENDER] ([BEZEICHNUNG], [LAND]) VALUES (N'Deutschland', N'D'), (N'Österreich', N'A'), (N'Schweiz', N'CH')
