@@ -67,6 +67,83 @@ Public Class ContactSyncTests
         End Try
     End Sub
 
+    ''' <summary>A contact saved in a folder bound to a distribution list (cRMSyncMode 5): its company and person
+    ''' with the link, the photo file, the user's abos, the list row and the change log; a change is logged; deleted,
+    ''' it leaves the list.</summary>
+    <Fact>
+    Public Sub NewContact_WithCompanyAndPhoto_InADistributionFolder()
+        Dim db As String = CrmSetup.NewDb("cont")
+        Dim addin As AddinModule = StartContacts(db, StoreWith(), EntrySyncMode.Automatic)
+        Try
+            Dim fld As Outlook.MAPIFolder = ContactFolder(addin)
+            Dim sidVert As Guid = BindToDistribution(db, fld)
+            Dim jpg As String = Path.GetTempFileName
+            File.WriteAllBytes(jpg, {&HFF, &HD8, &HFF, &HE0, 1, 2, 3})
+            ' the cRM search for a matching person and company: OK without a pick makes new records; Yes to questions
+            Using answers As New DialogAnswerer(Function(frm) If(TypeOf frm Is frmSelectcRMRecord, DialogResult.OK, DialogResult.Yes))
+                Dim ct As Outlook.ContactItem = fld.Items.Add(Outlook.OlItemType.olContactItem)
+                ct.FirstName = "Paula" : ct.LastName = "Bild" : ct.Email1Address = "paula@bild.de" : ct.CompanyName = "Bild AG"
+                ct.AddPicture(jpg)
+                ct.Save()
+                Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM PERSONEN p JOIN FIRMEN f ON f.SID_FIRMEN = p.RECID_FIRMEN WHERE p.NAME = 'Bild' AND f.FIRMA = 'Bild AG'") = 1, 40))
+                Dim sidP As Guid = New Guid(CrmSetup.PersonSid(db, "Bild"))
+                Dim sidF As Guid = CrmSetup.Exec(db, "SELECT SID_FIRMEN FROM FIRMEN WHERE FIRMA = 'Bild AG'")
+                Assert.Equal(File.ReadAllBytes(jpg), File.ReadAllBytes(CrmSetup.Exec(db, "SELECT FOTO FROM PERSONEN WHERE SID_PERSONEN = @p0", sidP).ToString))
+                Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM zVERTEILER WHERE RECID_VERTEILER = @p0 AND RECID_PERSONEN = @p1 AND RECID_FIRMEN = @p2", sidVert, sidP, sidF) = 1, 20))
+                Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM [" & strTABLE_ABOS & "] WHERE RECID_PERSONEN = @p0 AND CRMUSERNAME = 'tester'", sidP))
+                Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM [" & strTABLE_ABOS & "] WHERE [" & strABOS_SID_Firma & "] = @p0 AND CRMUSERNAME = 'tester'", sidF))
+                Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM PERSONENÄNDERUNGEN WHERE RECID_PERSONEN = @p0 AND RECID_ADRESSEN = @p1 AND FELD = 'NAME' AND NEUER_WERT = 'Bild' AND ÄNDERUNGSGRUND = 'Neuerfassung in Outlook'", sidP, sidF))
+
+                ' the user changes the mail address (after the cRM's save stamp, kept to the second): the person's row
+                ' and one change-log row with both values
+                Threading.Thread.Sleep(1100)
+                ct.Email1Address = "paula@neu.de"
+                ct.Save()
+                Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM PERSONENÄNDERUNGEN WHERE RECID_PERSONEN = @p0 AND FELD = 'EMAIL1' AND ALTER_WERT = 'paula@bild.de' AND NEUER_WERT = 'paula@neu.de' AND ÄNDERUNGSGRUND = 'Änderung in Outlook'", sidP) = 1, 40))
+                Assert.Equal("paula@neu.de", CrmSetup.Exec(db, "SELECT EMAIL1 FROM PERSONEN WHERE SID_PERSONEN = @p0", sidP))
+                ' deleted in the folder: the person leaves the list (the user agrees), the cRM keeps the person
+                ct.Delete()
+                Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM zVERTEILER WHERE RECID_PERSONEN = @p0", sidP) = 0, 30))
+                Assert.Contains(answers.Messages, Function(m) m.Contains(GetCultureString("000415")))
+                Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM PERSONEN WHERE SID_PERSONEN = @p0", sidP))
+            End Using
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>A cRM person of the folder's distribution list (its sync-log row) comes into the folder with its
+    ''' company and its photo.</summary>
+    <Fact>
+    Public Sub CrmPersonOfTheDistributionList_ComesWithPhoto()
+        Dim db As String = CrmSetup.NewDb("cont")
+        Dim addin As AddinModule = StartContacts(db, StoreWith(), EntrySyncMode.Automatic)
+        Try
+            Dim fld As Outlook.MAPIFolder = ContactFolder(addin)
+            Dim sidVert As Guid = BindToDistribution(db, fld)
+            Dim jpg As String = Path.Combine(objConnector.Settings.PicDir_Net, "foto.jpg")
+            File.WriteAllBytes(jpg, {&HFF, &HD8, &HFF, &HE0, 4, 5, 6})
+            Dim sid As Guid = Guid.NewGuid
+            CrmSetup.Exec(db, "INSERT INTO PERSONEN (SID_PERSONEN, RECID_FIRMEN, VORNAME, NAME, FOTO, LASTUSER) SELECT @p0, SID_FIRMEN, 'Frida', 'Foto', @p1, 'other' FROM FIRMEN WHERE FIRMA = 'Kunde GmbH'", sid, jpg)
+            CrmSetup.Exec(db, "INSERT INTO zVERTEILER (RECID_VERTEILER, RECID_PERSONEN) VALUES (@p0, @p1)", sidVert, sid)
+            Using New DialogAnswerer(DialogResult.OK)
+                LogChange(db, EventActionType.EntryEdited, Guid.NewGuid)
+                Dim lc As Double = objConnector.LastCheckValue
+                Assert.True(WaitFor(Function() objConnector.LastCheckValue <> lc, 30))
+                LogChange(db, EventActionType.EntryAdded, sid)
+                Assert.True(WaitFor(Function() fld.Items.Count = 1 AndAlso DirectCast(fld.Items(1), Outlook.ContactItem).HasPicture, 30))
+            End Using
+            Dim ct As Outlook.ContactItem = fld.Items(1)
+            Assert.Equal("Foto", ct.LastName)
+            Assert.Equal("Kunde GmbH", ct.CompanyName)
+            Dim copy As String = Path.GetTempFileName
+            ct.Attachments("ContactPicture.jpg").SaveAsFile(copy)
+            Assert.Equal(File.ReadAllBytes(jpg), File.ReadAllBytes(copy))
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub BasicSync_FromTheFolderPage_ComparesBothWays()
         Dim db As String = CrmSetup.NewDb("cont")
@@ -163,6 +240,24 @@ Public Class ContactSyncTests
         addin.OutlookApp.ActiveExplorer().CurrentFolder = fld
         Application.DoEvents()
         Return addin
+    End Function
+
+    ''' <summary>The data model of a cRM with a distribution view and the photo folder, as the options dialog
+    ''' sets them; the folder bound to a new distribution list (its folder page: cRMSyncMode 5).</summary>
+    Private Shared Function BindToDistribution(Db As String, Folder As Outlook.MAPIFolder) As Guid
+        Dim sidVert As Guid = Guid.NewGuid
+        CrmSetup.Exec(Db, "INSERT INTO VERTEILER (SID_VERTEILER, VERTEILERBEZEICHNUNG) VALUES (@p0, 'Newsletter')", sidVert)
+        With objConnector.Settings
+            .Table_VERTEILER = "VERTEILER" : .VERT_SID = "SID_VERTEILER" : .VERT_Name = "VERTEILERBEZEICHNUNG"
+            .Table_zVERTEILER = "zVERTEILER" : .zVERT_SID = "SID_zVERTEILER" : .zVERT_RECID_Vert = "RECID_VERTEILER"
+            .zVERT_SID_Firma = "RECID_FIRMEN" : .zVERT_SID_Pers = "RECID_PERSONEN"
+            .zVERT_ErfDat = "ERFDAT" : .zVERT_ErfUser = "ERFUSER" : .zVERT_LastDat = "LASTDAT" : .zVERT_LastUser = "LASTUSER"
+            .PicDir_Net = Directory.CreateDirectory(Path.Combine(Path.GetTempPath, "pics_" & Db)).FullName
+        End With
+        Dim fs As New clsFolderSettings(Folder.EntryID)
+        fs("cRMSyncMode") = "5" : fs("Distribution") = sidVert.ToString
+        fs.Save()
+        Return sidVert
     End Function
 
     Private Shared Function ContactFolder(Addin As AddinModule) As Outlook.MAPIFolder

@@ -36,12 +36,12 @@ Public Class RibbonTests
         Dim wnd As Form = addin.OutlookApp.ActiveExplorer().Window
         Dim objVersion As Version = ProgramVersion
         Try
-            Dim intLog As Integer = LogLength()
+            Dim dtLog As Date = Now
             Using d As New DialogAnswerer(DialogResult.OK)
                 ClickButton(wnd, addin.AdxRibbonButton2.Caption)
                 Assert.Empty(d.Messages)
             End Using
-            WaitForLog("Failed to request current version number from product website.", intLog)
+            WaitForLog("Failed to request current version number from product website.", dtLog)
 
             Dim strServed As String = ""
             Dim lstUrls As New List(Of String)
@@ -152,13 +152,14 @@ Friend Module LogFile
         End Get
     End Property
 
-    Public Function LogLength() As Integer
-        Return If(File.Exists(LogPath), File.ReadAllText(LogPath).Length, 0)
-    End Function
-
-    ''' <summary>Waits until Text is logged after the first Start characters of the log.</summary>
-    Public Sub WaitForLog(Text As String, Start As Integer)
-        Assert.True(WaitFor(Function() LogLength() > Start AndAlso File.ReadAllText(LogPath).Substring(Start).Contains(Text), 10), Text & " not logged in " & LogPath)
+    ''' <summary>Waits until Text is logged in an entry stamped at Since or later (the log's MaxSize mode cuts old
+    ''' entries from the file's start, so a position in the file does not last).</summary>
+    Public Sub WaitForLog(Text As String, Since As Date)
+        Dim dtSince As New Date(Since.Ticks - Since.Ticks Mod TimeSpan.TicksPerMillisecond)
+        Dim dtEntry As Date
+        Assert.True(WaitFor(Function() File.Exists(LogPath) AndAlso File.ReadAllLines(LogPath).Any(Function(l) l.Contains(Text) AndAlso l.Length > 23 AndAlso
+                                Date.TryParseExact(l.Substring(0, 23), "dd.MM.yyyy HH:mm:ss:fff", Globalization.CultureInfo.InvariantCulture, Globalization.DateTimeStyles.None, dtEntry) AndAlso dtEntry >= dtSince), 10),
+                    Text & " not logged in " & LogPath)
     End Sub
 
 End Module

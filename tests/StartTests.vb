@@ -32,12 +32,12 @@ Public Class StartTests
     Public Sub HandlerError_ReachesOnError_Logged()
         Dim addin As AddinModule = StartAddin()
         Dim strStyle As String = Path.Combine(App_CommonPath(AppDataPath.Styles), "Office2010Black.isl")
-        Dim intLog As Integer = LogLength()
+        Dim dtLog As Date = Now
         Try
             Using New FileStream(strStyle, FileMode.Create, FileAccess.ReadWrite, FileShare.None)
                 addin.ChangeOfficeColorScheme(OfficeColorScheme.Black)
             End Using
-            WaitForLog("AddinModule.AddinModule_OnError°|°Fehler°|°Sharing violation", intLog)
+            WaitForLog("AddinModule.AddinModule_OnError°|°Fehler°|°Sharing violation", dtLog)
         Finally
             File.Delete(strStyle)
             CloseInactive(addin)
