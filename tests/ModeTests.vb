@@ -175,19 +175,16 @@ Friend Module JobHelpers
     ''' NoModeSaving unset, no settings in the registry, no LanguageChanged handlers of earlier windows.</summary>
     Private bolNetworkWatched As Boolean
 
-    ''' <summary>The vendor's update server as this machine has it: none, so a request fails at once on a file
-    ''' that is not there (no socket: a refused one can stall the start under Mono for its whole timeout), or a
-    ''' test's server reached through this proxy.</summary>
-    Public UpdateServer As System.Net.WebProxy
+    ''' <summary>The folder of this machine that serves the vendor's update host (its paths below it), or Nothing:
+    ''' no server, so a request fails at once on a file that is not there. Files, not sockets: under Mono a
+    ''' request's socket in this busy process can stall the start for the request's whole timeout.</summary>
+    Public UpdateServer As String
 
     Private Class UpdateRequests
         Implements System.Net.IWebRequestCreate
 
         Public Function Create(Uri As Uri) As System.Net.WebRequest Implements System.Net.IWebRequestCreate.Create
-            If UpdateServer Is Nothing Then Return System.Net.WebRequest.CreateDefault(New Uri(Path.Combine(Path.GetTempPath(), "no-update-server", "currentversion.txt")))
-            Dim objRequest As System.Net.WebRequest = System.Net.WebRequest.CreateDefault(Uri)
-            objRequest.Proxy = UpdateServer
-            Return objRequest
+            Return System.Net.WebRequest.CreateDefault(New Uri(Path.Combine(If(UpdateServer, Path.Combine(Path.GetTempPath(), "no-update-server")), Uri.AbsolutePath.TrimStart("/"c))))
         End Function
     End Class
 

@@ -1,6 +1,5 @@
 Imports System.Collections
 Imports System.Drawing
-Imports System.Net
 
 ''' <summary>The ribbon's commands (jobs 6, 7, 9), the colour scheme (job 12) and the installer (job 13).</summary>
 Public Class RibbonTests
@@ -28,8 +27,8 @@ Public Class RibbonTests
     End Sub
 
     ''' <summary>Job 7: the update check logs an unreachable server; with the vendor's host name led to this
-    ''' machine (a proxy in this process: no change to the system's name resolution) it reads the version
-    ''' served here and tells the user.</summary>
+    ''' machine (in this process: no change to the system's name resolution) it reads the version served here
+    ''' and tells the user.</summary>
     <Fact>
     Public Sub UpdateCheck_ReportsUnreachable_ReadsServedVersion()
         Dim addin As AddinModule = StartAddin()
@@ -43,39 +42,27 @@ Public Class RibbonTests
             End Using
             WaitForLog("Failed to request current version number from product website.", dtLog)
 
-            Dim strServed As String = ""
-            Dim lstUrls As New List(Of String)
-            Using objServer As New HttpListener
-                objServer.Prefixes.Add("http://*:14451/")
-                objServer.Start()
-                Dim fnServe As AsyncCallback = Nothing
-                fnServe = Sub(ar)
-                              Try
-                                  Dim ctx As HttpListenerContext = objServer.EndGetContext(ar)
-                                  lstUrls.Add(ctx.Request.Url.Host & ctx.Request.Url.AbsolutePath)
-                                  Dim arrData As Byte() = System.Text.Encoding.ASCII.GetBytes(strServed)
-                                  ctx.Response.OutputStream.Write(arrData, 0, arrData.Length)
-                                  ctx.Response.Close()
-                                  objServer.BeginGetContext(fnServe, Nothing)
-                              Catch
-                              End Try
-                          End Sub
-                objServer.BeginGetContext(fnServe, Nothing)
-                UpdateServer = New WebProxy("http://127.0.0.1:14451")
-                ' the version in use: the user hears it is current
-                strServed = objVersion.Major & "." & objVersion.Minor & "." & objVersion.Build
-                Using d As New DialogAnswerer(DialogResult.OK)
-                    ClickButton(wnd, addin.AdxRibbonButton2.Caption)
-                    Assert.Contains(GetCultureString("001135"), d.Messages)
-                End Using
-                ' a newer build: the download is offered
-                strServed = objVersion.Major & "." & objVersion.Minor & "." & (objVersion.Build + 1)
-                Using d As New DialogAnswerer(DialogResult.No)
-                    ClickButton(wnd, addin.AdxRibbonButton2.Caption)
-                    Assert.Contains(GetCultureString("001134").Replace("@newversion", strServed), d.Messages)
-                End Using
+            ' the vendor's host led to a folder of this machine serving its currentversion.txt (a new folder each time:
+            ' the program keeps the response, so the file it read stays open)
+            Dim Serve As Action(Of String) = Sub(strVersion)
+                                                 UpdateServer = Path.Combine(Path.GetTempPath(), "update-" & Guid.NewGuid.ToString("N"))
+                                                 Dim strFile As String = Path.Combine(UpdateServer, "download", "olc" & objVersion.Major, "currentversion.txt")
+                                                 Directory.CreateDirectory(Path.GetDirectoryName(strFile))
+                                                 File.WriteAllText(strFile, strVersion)
+                                             End Sub
+            ' the version in use: the user hears it is current
+            Serve(objVersion.Major & "." & objVersion.Minor & "." & objVersion.Build)
+            Using d As New DialogAnswerer(DialogResult.OK)
+                ClickButton(wnd, addin.AdxRibbonButton2.Caption)
+                Assert.Contains(GetCultureString("001135"), d.Messages)
             End Using
-            Assert.Equal("www.software-vendor.example/download/olc" & objVersion.Major & "/currentversion.txt", lstUrls.First)
+            ' a newer build: the download is offered
+            Dim strServed As String = objVersion.Major & "." & objVersion.Minor & "." & (objVersion.Build + 1)
+            Serve(strServed)
+            Using d As New DialogAnswerer(DialogResult.No)
+                ClickButton(wnd, addin.AdxRibbonButton2.Caption)
+                Assert.Contains(GetCultureString("001134").Replace("@newversion", strServed), d.Messages)
+            End Using
         Finally
             UpdateServer = Nothing
             CloseInactive(addin)
