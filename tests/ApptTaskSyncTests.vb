@@ -368,12 +368,6 @@ Public Class ApptTaskSyncTests
                                   End Function)
     End Function
 
-    ''' <summary>Back to inactive (the next start begins in the last mode), Outlook closed.</summary>
-    Friend Shared Sub Finish(Addin As AddinModule)
-        PickMode(Addin, clsConnector.ConnectorMode.InActive)
-        CloseOutlook(Addin)
-    End Sub
-
 #End Region
 
 End Class

@@ -264,11 +264,6 @@ Public Class ContactSyncTests
         Return Addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts)
     End Function
 
-    Private Shared Sub Finish(Addin As AddinModule)
-        PickMode(Addin, clsConnector.ConnectorMode.InActive)
-        CloseOutlook(Addin)
-    End Sub
-
 #End Region
 
 End Class

@@ -46,7 +46,7 @@ Public Class EventTests
             ApptTaskSyncTests.SetUpFolder(addin, cal, Nothing)
             Assert.False(Watched(cal.EntryID))
         Finally
-            ApptTaskSyncTests.Finish(addin)
+            CrmSetup.Finish(addin)
         End Try
     End Sub
 
@@ -112,7 +112,7 @@ Public Class EventTests
             Assert.True(WaitFor(Function() has("Danach"), 30))
             Assert.False(has("Verworfen"))
         Finally
-            ApptTaskSyncTests.Finish(addin)
+            CrmSetup.Finish(addin)
         End Try
     End Sub
 
