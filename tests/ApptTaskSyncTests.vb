@@ -95,9 +95,11 @@ Public Class ApptTaskSyncTests
             appt.Categories = "cRM"
             appt.Save()
             NewCrmRow(db, "Termin", "Messe")
-            Using BasicSync(addin)
+            Using d As DialogAnswerer = BasicSync(addin)
                 Assert.True(WaitFor(Function() cal.Items.Cast(Of Outlook.AppointmentItem).Any(Function(a) a.Subject = "Messe"), 60))
                 Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF = 'Jahresgespräch'") = 1, 30))
+                ' the comparison ends with its report
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(GetCultureString("000396").Replace("@status", GetCultureString("000410"))), 60))
             End Using
         Finally
             Finish(addin)
