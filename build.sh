@@ -5,6 +5,8 @@
 #        ./build.sh -class ModeTests -verbose   the tests of one class (more -class: more classes)
 set -uo pipefail
 cd "$(dirname "$0")"
+# the tests need a display: without one the whole run goes under xvfb-run (one X server for all)
+[ "${1:-}" = "--no-test" ] || [ -n "${DISPLAY:-}" ] || exec xvfb-run -a "$PWD/$(basename "$0")" "$@"
 flock /tmp/outlookcrm-build.lock dotnet build build.proj -nologo -v:q -p:Configuration=Debug || exit 1
 [ "${1:-}" = "--no-test" ] && exit 0
 
@@ -30,7 +32,7 @@ for class in "${classes[@]}"; do
     mkdir -p "$HOME" && install_languages
     RUN=(timeout -k 30 ${TEST_TIMEOUT:-600} mono "$(cat "$OUT/runner.path")" "$OUT/Tests.dll" -noappdomain -parallel none -class "Tests.$class" -xml "$HOMES/results-$class.xml" ${args[@]+"${args[@]}"})
     rm -f "$HOMES/results-$class.xml"
-    if [ -n "${DISPLAY:-}" ]; then "${RUN[@]}"; else xvfb-run -a "${RUN[@]}"; fi
+    "${RUN[@]}"
     code=$?
     [ -f "$HOMES/results-$class.xml" ] && break
     echo "$class: the test process ended without results (exit code $code)"
