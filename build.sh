@@ -31,7 +31,6 @@ for class in "${classes[@]}"; do
     export HOME=$HOMES/$class.$try
     mkdir -p "$HOME" && install_languages
     RUN=(timeout -k 30 ${TEST_TIMEOUT:-600} mono "$(cat "$OUT/runner.path")" "$OUT/Tests.dll" -noappdomain -parallel none -class "Tests.$class" -xml "$HOMES/results-$class.xml" ${args[@]+"${args[@]}"})
-    rm -f "$HOMES/results-$class.xml"
     "${RUN[@]}"
     code=$?
     [ -f "$HOMES/results-$class.xml" ] && break

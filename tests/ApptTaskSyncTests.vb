@@ -99,7 +99,7 @@ Public Class ApptTaskSyncTests
                 Assert.True(WaitFor(Function() cal.Items.Cast(Of Outlook.AppointmentItem).Any(Function(a) a.Subject = "Messe"), 60))
                 Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF = 'Jahresgespräch'") = 1, 30))
                 ' the comparison ends with its report
-                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(GetCultureString("000396").Replace("@status", GetCultureString("000410"))), 60))
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(CrmSetup.SyncReport("000410")), 60))
             End Using
         Finally
             Finish(addin)
@@ -164,7 +164,7 @@ Public Class ApptTaskSyncTests
                                         Return frm IsNot Nothing
                                     End Function, 60))
                 frm.Invoke(New MethodInvoker(Sub() frm.Button1.PerformClick()))
-                Dim strAborted As String = GetCultureString("000396").Replace("@status", GetCultureString("000409"))
+                Dim strAborted As String = CrmSetup.SyncReport("000409")
                 Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(strAborted), 60))
                 Assert.True(WaitFor(Function() objEventBuffer.EventCount = 0, 90))
             End Using

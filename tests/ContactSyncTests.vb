@@ -170,7 +170,7 @@ Public Class ContactSyncTests
                                         fld.Items.Cast(Of Object).Any(Function(i) TypeOf i Is Outlook.ContactItem AndAlso DirectCast(i, Outlook.ContactItem).LastName = "Muster"), 60))
                 WaitFor(Function() d.Messages.ToArray.Any(Function(m) m.Contains("Erika Beispiel")), 10)
                 ' the comparison ends with its report
-                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(GetCultureString("000396").Replace("@status", GetCultureString("000410"))), 60))
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(CrmSetup.SyncReport("000410")), 60))
             End Using
         Finally
             Finish(addin)

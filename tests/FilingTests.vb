@@ -220,6 +220,11 @@ Friend Module CrmSetup
         CloseOutlook(Addin)
     End Sub
 
+    ''' <summary>The full comparison's closing report: 000410 when it ran through, 000409 when cancelled.</summary>
+    Public Function SyncReport(Status As String) As String
+        Return GetCultureString("000396").Replace("@status", GetCultureString(Status))
+    End Function
+
     ''' <summary>The options dialog from the ribbon, its data model button, Yes to its question, closed with OK.</summary>
     Public Sub AutoModel(Addin As AddinModule)
         Using New DialogAnswerer(Function(frm)
