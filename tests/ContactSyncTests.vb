@@ -89,6 +89,9 @@ Public Class ContactSyncTests
                 Dim sidP As Guid = New Guid(CrmSetup.PersonSid(db, "Bild"))
                 Dim sidF As Guid = CrmSetup.Exec(db, "SELECT SID_FIRMEN FROM FIRMEN WHERE FIRMA = 'Bild AG'")
                 Assert.Equal(File.ReadAllBytes(jpg), File.ReadAllBytes(CrmSetup.Exec(db, "SELECT FOTO FROM PERSONEN WHERE SID_PERSONEN = @p0", sidP).ToString))
+                ' the cRM user of both rows: the user's employee row
+                Assert.Equal("tester", CrmSetup.Exec(db, "SELECT CRMUSERNAME FROM PERSONEN WHERE SID_PERSONEN = @p0", sidP))
+                Assert.Equal("tester", CrmSetup.Exec(db, "SELECT CRMUSERNAME FROM FIRMEN WHERE SID_FIRMEN = @p0", sidF))
                 Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM zVERTEILER WHERE RECID_VERTEILER = @p0 AND RECID_PERSONEN = @p1 AND RECID_FIRMEN = @p2", sidVert, sidP, sidF) = 1, 20))
                 Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM [" & strTABLE_ABOS & "] WHERE RECID_PERSONEN = @p0 AND CRMUSERNAME = 'tester'", sidP))
                 Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM [" & strTABLE_ABOS & "] WHERE [" & strABOS_SID_Firma & "] = @p0 AND CRMUSERNAME = 'tester'", sidF))

@@ -247,7 +247,7 @@ Public Class ADXOlForm_MailDetails
             Try
 
                 objLogger.Write("Retrieving mail details (SQL = " & strSQL & ")", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_DEBUG_INFO, System.Reflection.MethodInfo.GetCurrentMethod().DeclaringType.Name, System.Reflection.MethodInfo.GetCurrentMethod().Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString())
-                objReader.Get_QueryResult(strSQL, CommandBehavior.SingleResult)
+                objReader.Get_QueryResult(strSQL)
 
                 With objReader
                     Dim intMailRowIndex As Integer = 0

@@ -1276,7 +1276,7 @@ Friend Class clsContact_cRM
                     If FieldValue <> "**not used**" Then
                         SQL_Command &= ",[" & FieldName & "]"
                         If FieldValue.Length > 0 Then
-                            strResult &= "," & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName)
+                            strResult &= "," & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName, Force:=False)
                         Else
                             strResult &= ",NULL"
                         End If
@@ -1285,7 +1285,7 @@ Friend Class clsContact_cRM
                     If FieldValue <> "**not used**" Then
                         SQL_Command &= ",[" & FieldName & "]"
                         If FieldValue.Length > 0 Then
-                            strResult &= "," & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName)
+                            strResult &= "," & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName, Force:=False)
                         Else
                             strResult &= ",NULL"
                         End If
@@ -1331,13 +1331,13 @@ Friend Class clsContact_cRM
                         If FieldValue <> "**not used**" AndAlso FieldValue <> GetDbValue(objDbRecord, FieldName) Then
                             strOldValue = GetDbValue(objDbRecord, FieldName).ToString
                             strNewValue = FieldValue.ToString
-                            strResult = ",[" & FieldName & "] = " & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName)
+                            strResult = ",[" & FieldName & "] = " & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName, Force:=False)
                         End If
                     Case Else
                         If FieldValue <> "**not used**" AndAlso FieldValue <> GetDbValue(objDbRecord, FieldName) Then
                             strOldValue = GetDbValue(objDbRecord, FieldName).ToString
                             strNewValue = FieldValue.ToString
-                            strResult = ",[" & FieldName & "] = " & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName)
+                            strResult = ",[" & FieldName & "] = " & objConnector.objDb.GetSQLValue(FieldValue, TableName, FieldName, Force:=False)
                         End If
                 End Select
 

@@ -688,7 +688,8 @@ Public Class clsDb_SQL
                                 ByVal FieldName As String, _
                                 Optional ByVal WithTime As Boolean = False, _
                                 Optional ByVal FormatPattern As String = "", _
-                                Optional ByVal TimeString As Boolean = False) As String
+                                Optional ByVal TimeString As Boolean = False, _
+                                Optional ByVal Force As Boolean = True) As String
         Dim strResult As String = String.Empty
         Dim lngFieldSize As Integer = 8000
 
@@ -711,6 +712,9 @@ Public Class clsDb_SQL
 
         '   Prüfen ob Eingabe NULL ist
         If Content Is Nothing Then Return "NULL"
+
+        '   ohne Force wird ein Wert, der schon ein SQL-Ausdruck ist (NULL oder '...' / N'...'), unverändert übergeben
+        If Not Force AndAlso System.Text.RegularExpressions.Regex.IsMatch(Content.ToString, "^(NULL|N?'([^']|'')*')$") Then Return Content.ToString
 
         Select Case strResult.ToLower
             Case "uniqueidentifier"

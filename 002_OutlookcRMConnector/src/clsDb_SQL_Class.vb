@@ -244,7 +244,7 @@ Public Class clsSQL_Reader
     intCommandTimeOut = CommandTimeOut
   End Sub
 
-  Public Function Get_QueryResult(ByVal SelectCommand As String, ByVal Behaviour As CommandBehavior) As Boolean
+  Public Function Get_QueryResult(ByVal SelectCommand As String, Optional ByVal Behaviour As CommandBehavior = CommandBehavior.Default) As Boolean
     Dim objCommand As New SqlClient.SqlCommand
     Dim bolResult As Boolean = False
     Outlook_cRMConnector.modStandard.objLogger.Write("Executing query = " & SelectCommand,
