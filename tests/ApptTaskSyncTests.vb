@@ -245,9 +245,9 @@ Public Class ApptTaskSyncTests
 
 #Region "Set-up"
 
-    ''' <summary>The calendar's Properties (File menu), its cRM page's full comparison, OK; the other questions
+    ''' <summary>The current folder's Properties (File menu), its cRM page's full comparison, OK; the other questions
     ''' answered Yes until the answerer is disposed.</summary>
-    Private Shared Function BasicSync(Addin As AddinModule) As DialogAnswerer
+    Friend Shared Function BasicSync(Addin As AddinModule) As DialogAnswerer
         Dim d As New DialogAnswerer(Function(frm)
                                         Threading.Thread.Sleep(500)
                                         If frm.Text.StartsWith("Properties") Then

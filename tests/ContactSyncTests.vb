@@ -180,6 +180,21 @@ Public Class ContactSyncTests
         End Try
     End Sub
 
+    ''' <summary>A full comparison before the data model is set: without match criteria no contact matches, the
+    ''' comparison ends with its report and the program runs on.</summary>
+    <Fact>
+    Public Sub BasicSync_WithoutMatchCriteria_EndsWithItsReport()
+        Dim db As String = CrmSetup.NewDb("cont")
+        Dim addin As AddinModule = StartContacts(db, StoreWith(ContactXml("Erika", "Beispiel", "erika@beispiel.de", "")), DataModel:=False)
+        Try
+            Using d As DialogAnswerer = ApptTaskSyncTests.BasicSync(addin)
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(CrmSetup.SyncReport("000410")), 60))
+            End Using
+        Finally
+            Finish(addin)
+        End Try
+    End Sub
+
     <Fact>
     Public Sub EventQueue_MergesEventsOfOneItem()
         If objLogger Is Nothing Then objLogger = New UNI_Logger.Log
@@ -221,15 +236,15 @@ Public Class ContactSyncTests
         Return strPath
     End Function
 
-    ''' <summary>Network mode on a seeded cRM, the data model from the options dialog, the contacts folder synced
-    ''' (settings as its folder page writes them) and shown.</summary>
-    Private Shared Function StartContacts(Db As String, Store As String, Optional Mode As EntrySyncMode = EntrySyncMode.ManualOnly) As AddinModule
+    ''' <summary>Network mode on a seeded cRM, the data model from the options dialog (unless not wanted), the contacts
+    ''' folder synced (settings as its folder page writes them) and shown.</summary>
+    Private Shared Function StartContacts(Db As String, Store As String, Optional Mode As EntrySyncMode = EntrySyncMode.ManualOnly, Optional DataModel As Boolean = True) As AddinModule
         CrmSetup.Exec(Db, "SELECT 1")
         CrmSetup.Seed(Db)
         CrmSetup.Exec(Db, "INSERT INTO KATEGORIEN (BEZEICHNUNG, KONTAKTKATEGORIE) VALUES ('Kunde', @p0)", True)
         Dim addin As AddinModule = StartActive(Db, Store)
         objConnector.Settings.cRM_NetUser = "tester"
-        CrmSetup.AutoModel(addin)
+        If DataModel Then CrmSetup.AutoModel(addin)
         Dim fld As Outlook.MAPIFolder = ContactFolder(addin)
         Dim fs As New clsFolderSettings(fld.EntryID)
         fs("FolderType") = "Contact" : fs("FolderName") = fld.Name

@@ -175,9 +175,9 @@ Friend Module JobHelpers
     ''' NoModeSaving unset, no settings in the registry, no LanguageChanged handlers of earlier windows.</summary>
     Private bolNetworkWatched As Boolean
 
-    ''' <summary>The folder of this machine that serves the vendor's update host (its paths below it), or Nothing:
-    ''' no server, so a request fails at once on a file that is not there. Files, not sockets: under Mono a
-    ''' request's socket in this busy process can stall the start for the request's whole timeout.</summary>
+    ''' <summary>The web server of this machine that serves the vendor's update host (its paths below it), or Nothing:
+    ''' no server, so a request fails at once on a file that is not there. A file, not a socket, at the start: under
+    ''' Mono a request's socket in this busy process can stall the start for the request's whole timeout.</summary>
     Public UpdateServer As String
 
     Private Class UpdateRequests

@@ -26,14 +26,17 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 7: the update check logs an unreachable server; with the vendor's host name led to this
-    ''' machine (in this process: no change to the system's name resolution) it reads the version served here
-    ''' and tells the user.</summary>
+    ''' <summary>Job 7: the update check logs an unreachable server; with the vendor's host name led to a web server
+    ''' of this machine (in this process: no change to the system's name resolution) it reads the version served
+    ''' there and tells the user, each of three checks in a row (a response left open holds one of the two
+    ''' connections to the host, and the third check would wait for one).</summary>
     <Fact>
     Public Sub UpdateCheck_ReportsUnreachable_ReadsServedVersion()
         Dim addin As AddinModule = StartAddin()
         Dim wnd As Form = addin.OutlookApp.ActiveExplorer().Window
         Dim objVersion As Version = ProgramVersion
+        Dim tcpServer As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        Dim strServed As String = ""
         Try
             Dim dtLog As Date = Now
             Using d As New DialogAnswerer(DialogResult.OK)
@@ -42,29 +45,42 @@ Public Class RibbonTests
             End Using
             WaitForLog("Failed to request current version number from product website.", dtLog)
 
-            ' the vendor's host led to a folder of this machine serving its currentversion.txt (a new folder each time:
-            ' the program keeps the response, so the file it read stays open)
-            Dim Serve As Action(Of String) = Sub(strVersion)
-                                                 UpdateServer = Path.Combine(Path.GetTempPath(), "update-" & Guid.NewGuid.ToString("N"))
-                                                 Dim strFile As String = Path.Combine(UpdateServer, "download", "olc" & objVersion.Major, "currentversion.txt")
-                                                 Directory.CreateDirectory(Path.GetDirectoryName(strFile))
-                                                 File.WriteAllText(strFile, strVersion)
-                                             End Sub
+            ' a plain web server (HTTP/1.0: a connection a request) answering with the version of the moment
+            tcpServer.Start()
+            Call New Threading.Thread(Sub()
+                                          Try
+                                              Do
+                                                  Using cn As Net.Sockets.TcpClient = tcpServer.AcceptTcpClient()
+                                                      cn.GetStream().Read(New Byte(4095) {}, 0, 4096)
+                                                      Dim aryAnswer As Byte() = System.Text.Encoding.ASCII.GetBytes("HTTP/1.0 200 OK" & vbCrLf & "Content-Length: " & strServed.Length & vbCrLf & vbCrLf & strServed)
+                                                      cn.GetStream().Write(aryAnswer, 0, aryAnswer.Length)
+                                                  End Using
+                                              Loop
+                                          Catch ' the server stopped
+                                          End Try
+                                      End Sub) With {.IsBackground = True}.Start()
+            UpdateServer = "http://127.0.0.1:" & CType(tcpServer.LocalEndpoint, Net.IPEndPoint).Port & "/"
             ' the version in use: the user hears it is current
-            Serve(objVersion.Major & "." & objVersion.Minor & "." & objVersion.Build)
+            strServed = objVersion.Major & "." & objVersion.Minor & "." & objVersion.Build
             Using d As New DialogAnswerer(DialogResult.OK)
                 ClickButton(wnd, addin.AdxRibbonButton2.Caption)
                 Assert.Contains(GetCultureString("001135"), d.Messages)
             End Using
             ' a newer build: the download is offered
-            Dim strServed As String = objVersion.Major & "." & objVersion.Minor & "." & (objVersion.Build + 1)
-            Serve(strServed)
+            strServed = objVersion.Major & "." & objVersion.Minor & "." & (objVersion.Build + 1)
             Using d As New DialogAnswerer(DialogResult.No)
                 ClickButton(wnd, addin.AdxRibbonButton2.Caption)
                 Assert.Contains(GetCultureString("001134").Replace("@newversion", strServed), d.Messages)
             End Using
+            ' a newer major version: announced
+            strServed = (objVersion.Major + 1) & ".0.0"
+            Using d As New DialogAnswerer(DialogResult.OK)
+                ClickButton(wnd, addin.AdxRibbonButton2.Caption)
+                Assert.Contains(GetCultureString("001133").Replace("@majorversion", (objVersion.Major + 1).ToString), d.Messages)
+            End Using
         Finally
             UpdateServer = Nothing
+            tcpServer.Stop()
             CloseInactive(addin)
         End Try
     End Sub
@@ -84,18 +100,18 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 12: Office's colour scheme picks the style file in the Styles folder and the panes' colour.</summary>
+    ''' <summary>Job 12: Office's theme picked in the explorer: the shipped style file of the scheme in the Styles folder
+    ''' and the panes' colour.</summary>
     <Fact>
     Public Sub ColorScheme_LoadsStyleFileOfTheScheme()
         Dim addin As AddinModule = StartAddin()
-        Dim strStyle As String = Path.Combine(App_CommonPath(AppDataPath.Styles), "Office2010Blue.isl")
         Try
-            File.WriteAllText(strStyle, "<styleLibrary />")
-            addin.ChangeOfficeColorScheme(AddinExpress.MSO.OfficeColorScheme.Blue)
-            Assert.Equal(strStyle, addin.GetColorScheme())
+            Dim mnuTheme As ToolStripMenuItem = addin.OutlookApp.ActiveExplorer().Window.MainMenuStrip.Items.OfType(Of ToolStripMenuItem).SelectMany(Function(m) m.DropDownItems.OfType(Of ToolStripMenuItem)).Single(Function(m) m.Text = "Office &theme")
+            mnuTheme.DropDownItems.OfType(Of ToolStripItem).Single(Function(m) m.Text = "Blue").PerformClick()
+            Assert.Equal(Path.Combine(App_CommonPath(AppDataPath.Styles), "Office2010Blue.isl"), addin.GetColorScheme())
+            Assert.True(File.Exists(addin.GetColorScheme()))
             Assert.Equal(Color.FromArgb(213, 228, 242), addin.ThemeBackColor)
         Finally
-            File.Delete(strStyle)
             CloseInactive(addin)
         End Try
     End Sub

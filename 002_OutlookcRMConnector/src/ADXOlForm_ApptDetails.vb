@@ -101,7 +101,7 @@ Public Class ADXOlForm_ApptDetails
                 If dtRecord Is Nothing OrElse dtRecord.Rows.Count = 0 Then Return
 
                 Dim dr As DataRow = dtRecord.Rows(0)
-                AddRow(GetCultureString("000283"), ViewOf(.cRM_CommView, .Table_KOMMUNIKATION), .Table_KOMMUNIKATION, dr("SID"))
+                AddRow(GetCultureString(If(strItemType = "taskitem", "001184", "001183")), ViewOf(.cRM_CommView, .Table_KOMMUNIKATION), .Table_KOMMUNIKATION, dr("SID"))
                 AddRow(GetCultureString("000278").Replace("@target", IsNullOrNothing(dr("NAME_PERSON"), "").ToString), ViewOf(.cRM_PersonView, .Table_PERSONEN), .Table_PERSONEN, dr("SID_P"))
                 AddRow(GetCultureString("000278").Replace("@target", IsNullOrNothing(dr("NAME_FIRMA"), "").ToString), ViewOf(.cRM_CompanyView, .Table_FIRMEN), .Table_FIRMEN, dr("SID_C"))
                 AddRow(GetCultureString("000279").Replace("@target", IsNullOrNothing(dr("NAME_USER"), "").ToString), ViewOf(.cRM_EmployeeView, .Table_EMP), .Table_EMP, dr("SID_M"))

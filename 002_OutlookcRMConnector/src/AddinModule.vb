@@ -1982,8 +1982,10 @@ Public Class AddinModule
 		Dim strWebFolder As String = "http://www.software-vendor.example/download/olc" & My.Application.Info.Version.Major.ToString
 		Dim strVersion As String = String.Empty
 		Try
-			Dim objResponse As System.Net.WebResponse = System.Net.WebRequest.Create(strWebFolder & "\currentversion.txt").GetResponse
-			strVersion = New System.IO.StreamReader(objResponse.GetResponseStream).ReadToEnd.Trim
+			Using objResponse As System.Net.WebResponse = System.Net.WebRequest.Create(strWebFolder & "\currentversion.txt").GetResponse,
+				  objReader As New System.IO.StreamReader(objResponse.GetResponseStream)
+				strVersion = objReader.ReadToEnd.Trim
+			End Using
 		Catch ex As Exception
 			objLogger.Write(ex, "Failed to request current version number from product website.", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
 		End Try

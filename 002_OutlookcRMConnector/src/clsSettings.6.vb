@@ -321,7 +321,7 @@ Partial Public Class clsSettings
                     ' the trimmed input is non-empty. A cancelled dialog keeps the prefilled
                     ' value, so the loop ends at once when LastUser or App_User gave a name and
                     ' only repeats when both were empty.
-                    response = MyInputBox(getCultureString("000486"), getCultureString("000518"), Result, False)
+                    response = MyInputBox(getCultureString("000518"), getCultureString("000486"), Result, False)
                     If response.DialogResult = System.Windows.Forms.DialogResult.OK Then
                         Result = response.InputValue.Trim
                     End If
@@ -403,7 +403,7 @@ Partial Public Class clsSettings
                     Do
                         ' Same prompt loop as cRM_NetUser but with a different message text. It
                         ' also runs only when both the local and the network user are unset.
-                        response = MyInputBox(getCultureString("000486"), getCultureString("000519"), Result, False)
+                        response = MyInputBox(getCultureString("000519"), getCultureString("000486"), Result, False)
                         If response.DialogResult = System.Windows.Forms.DialogResult.OK Then
                             Result = response.InputValue.Trim
                         End If

@@ -1185,9 +1185,8 @@ Public Class clsSyncAll
 
                 ' Each criterion starts with vbCrLf (2 characters) plus " AND" (4 characters), so
                 ' Substring(6) strips exactly that and leaves " ([..." as the first condition.
-                ' Both strings need at least one configured criterion: Substring(6) throws on a
-                ' string shorter than six characters, and neither this call nor the FindDbMatch
-                ' call in SyncAll sits inside a Try.
+                ' Without a configured criterion on both sides there is no match (no key).
+                If strSQLCommand_1.Length = 0 OrElse strSQLCommand_2.Length = 0 Then Return strKey
                 strSQLCommand_1 = strSQLCommand_1.Substring(6)
                 strSQLCommand_2 = strSQLCommand_2.Substring(6)
 

@@ -45,6 +45,7 @@ Namespace AddinExpress.MSO
             AddHandler window.ItemContextMenu.Opening, AddressOf OnContextMenuOpening
             AddHandler window.FolderPropertiesOpening, AddressOf OnFolderPropertiesOpening
             AddHandler window.FolderPropertiesApply, AddressOf OnFolderPropertiesApply
+            AddHandler window.OfficeThemeChanged, AddressOf OnOfficeThemeChanged
             AddHandler explorer.FolderSwitch, AddressOf OnFolderSwitch
             AddHandler explorer.SelectionChange, AddressOf OnSelectionChange
             AddHandler explorer.Activate, AddressOf OnActivated
@@ -52,6 +53,7 @@ Namespace AddinExpress.MSO
                              RemoveHandler window.ItemContextMenu.Opening, AddressOf OnContextMenuOpening
                              RemoveHandler window.FolderPropertiesOpening, AddressOf OnFolderPropertiesOpening
                              RemoveHandler window.FolderPropertiesApply, AddressOf OnFolderPropertiesApply
+                             RemoveHandler window.OfficeThemeChanged, AddressOf OnOfficeThemeChanged
                              RemoveHandler explorer.FolderSwitch, AddressOf OnFolderSwitch
                              RemoveHandler explorer.SelectionChange, AddressOf OnSelectionChange
                              RemoveHandler explorer.Activate, AddressOf OnActivated
@@ -132,6 +134,11 @@ Namespace AddinExpress.MSO
                                  e.Dispose()
                              Next
                          End Sub)
+        End Sub
+
+        ''' <summary>Office's theme changed by the user: the module hears it as from Office.</summary>
+        Private Sub OnOfficeThemeChanged(theme As Integer)
+            m_module.ChangeOfficeColorScheme(CType(theme, OfficeColorScheme))
         End Sub
 
         Private Sub HookKeys()

@@ -17,8 +17,10 @@
 ' - ExplorerWindow.ItemContextMenu As ContextMenuStrip: the item list's context menu (Open, Delete;
 '   add more items to it).
 ' - ExplorerWindow events: FolderPropertiesOpening(folder As MAPIFolder, pages As TabControl),
-'   raised by the folder Properties dialog before it shows (add TabPages to pages), and
-'   FolderPropertiesApply(folder As MAPIFolder), raised on OK and on Apply.
+'   raised by the folder Properties dialog before it shows (add TabPages to pages),
+'   FolderPropertiesApply(folder As MAPIFolder), raised on OK and on Apply, and
+'   OfficeThemeChanged(theme As Integer), raised when the user picks Office's theme (Options menu),
+'   after it is kept as Office keeps it (HKCU\Software\Microsoft\Office\(version).0\Common, "UI Theme").
 ' - Object-model events: Explorer.Activate (window activated), BeforeFolderSwitch, FolderSwitch,
 '   SelectionChange; Inspectors.NewInspector (before the inspector window shows); Inspector.Activate;
 '   Application.Quit; item PropertyChange/Write/BeforeDelete; Items ItemAdd/ItemChange/ItemRemove;
@@ -48,6 +50,7 @@ Namespace Microsoft.Office.Interop.Outlook
 
         Public Event FolderPropertiesOpening(folder As MAPIFolder, pages As TabControl)
         Public Event FolderPropertiesApply(folder As MAPIFolder)
+        Public Event OfficeThemeChanged(theme As Integer)
 
         Friend Sub New(explorer As Explorer)
             objExplorer = explorer
@@ -68,6 +71,12 @@ Namespace Microsoft.Office.Interop.Outlook
             mnuFile.DropDownItems.Add(New ToolStripSeparator)
             mnuFile.DropDownItems.Add("&Close", Nothing, Sub() Close())
             mnuMain.Items.Add(mnuFile)
+            Dim mnuTheme As New ToolStripMenuItem("Office &theme")
+            For Each strTheme As String In {"Blue=1", "Silver=2", "Black=3", "Dark gray=4", "Light gray=6", "White=7"}
+                Dim intTheme As Integer = CInt(strTheme.Split("="c)(1))
+                mnuTheme.DropDownItems.Add(strTheme.Split("="c)(0), Nothing, Sub() SetOfficeTheme(intTheme))
+            Next
+            mnuMain.Items.Add(New ToolStripMenuItem("&Options", Nothing, mnuTheme))
 
             cmnItems.Items.Add("&Open", Nothing, Sub() OpenSelected())
             cmnItems.Items.Add("&Delete", Nothing, Sub() DeleteSelected())
@@ -102,6 +111,14 @@ Namespace Microsoft.Office.Interop.Outlook
 
             FillTree()
             FillList()
+        End Sub
+
+        ''' <summary>Office's theme picked by the user: kept in the registry as Office keeps it, then OfficeThemeChanged.</summary>
+        Private Sub SetOfficeTheme(Theme As Integer)
+            Using key As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey("Software\Microsoft\Office\" & CInt(Val(objExplorer.App.Version)).ToString & ".0\Common")
+                key.SetValue("UI Theme", Theme)
+            End Using
+            RaiseEvent OfficeThemeChanged(Theme)
         End Sub
 
         Public ReadOnly Property RibbonPanel As FlowLayoutPanel

@@ -80,6 +80,9 @@ CREATE TABLE [dbo].[PERSONENÄNDERUNGEN] (
   [RECID_PERSONEN] uniqueidentifier NULL, [RECID_ADRESSEN] uniqueidentifier NULL, [DATUM] datetime NULL,
   [CRMUSERNAME] nvarchar(20) NULL, [FELD] nvarchar(100) NULL, [ALTER_WERT] nvarchar(max) NULL,
   [NEUER_WERT] nvarchar(max) NULL, [ÄNDERUNGSGRUND] nvarchar(255) NULL, [HERKUNFT] nvarchar(50) NULL)
+
+CREATE TABLE [dbo].[cmbt_Users] (
+  [LoginName] nvarchar(20) NOT NULL PRIMARY KEY)
 GO
 
 INSERT INTO [dbo].[TYP] ([BEZEICHNUNG]) VALUES (N'Mail'), (N'Termin'), (N'Aufgabe'), (N'Telefonat'), (N'Notiz')
