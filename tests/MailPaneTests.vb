@@ -74,7 +74,7 @@ Public Class MailPaneTests
                 Raise(grd, "OnKeyUp", New KeyEventArgs(Keys.Delete))
             End Using
             Assert.Equal({"Erika Extra"}, grd.Rows.Cast(Of UltraGridRow).Select(Function(r) r.Cells("Info").Value.ToString))
-            pane.btnAssign.PerformClick()
+            UserClick(pane.btnAssign)
             Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION k JOIN PERSONEN p ON p.SID_PERSONEN = k.RECID_PERSONEN WHERE k.BETREFF = 'Angebot' AND p.NAME = 'Extra'"))
             Assert.Equal(2, CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF = 'Angebot'"))
 
@@ -239,7 +239,7 @@ Public Class MailPaneTests
     ''' <summary>The toolbar search's menu item with this caption, the rows of these SIDs picked in frmSelectcRMRecord.</summary>
     Private Shared Sub Search(Pane As ADXOlForm_MailAssignment, Caption As String, SidColumn As String, ParamArray Sids() As String)
         Using New DialogAnswerer(Function(f) If(TypeOf f Is frmSelectcRMRecord, PickRows(DirectCast(f, frmSelectcRMRecord), SidColumn, Sids), DialogResult.Yes))
-            Pane.uddbSearch.PerformClick()
+            UserClick(Pane.uddbSearch)
             Dim menu As ContextMenuStrip = DirectCast(GetType(Infragistics.Win.Misc.UltraDropDownButton).GetField("_menu", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(Pane.uddbSearch), ContextMenuStrip)
             menu.Items.Cast(Of ToolStripItem).Single(Function(i) i.Text = Caption).PerformClick()
             menu.Close()

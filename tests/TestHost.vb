@@ -56,6 +56,26 @@ Friend Module TestHost
         Return lst
     End Function
 
+    ''' <summary>A user's mouse click on Target, at At in it (else its middle), on the window's thread: the window shows
+    ''' Target at that point (within the bounds of the window and of every parent, no other control over it) and lets
+    ''' it take the click (enabled); then Click (else the button's click).</summary>
+    Public Sub UserClick(Target As Control, Optional At As Drawing.Point? = Nothing, Optional Click As Action = Nothing)
+        Dim wnd As Control = Target.TopLevelControl
+        Dim bolOwnThread As Boolean = Not wnd.InvokeRequired
+        wnd.Invoke(New MethodInvoker(Sub()
+                                         Dim pt As Drawing.Point = Target.PointToScreen(If(At, New Drawing.Point(Target.Width \ 2, Target.Height \ 2)))
+                                         Assert.True(wnd.ClientRectangle.Contains(wnd.PointToClient(pt)), Target.Name & " lies outside its window")
+                                         Dim hit As Control = wnd
+                                         Do While hit IsNot Target AndAlso hit IsNot Nothing
+                                             hit = hit.GetChildAtPoint(hit.PointToClient(pt), GetChildAtPointSkip.Invisible)
+                                         Loop
+                                         Assert.True(hit Is Target, Target.Name & " is not shown at its place")
+                                         Assert.True(Target.Enabled, Target.Name & " takes no clicks")
+                                         If Click IsNot Nothing Then Click() Else DirectCast(Target, IButtonControl).PerformClick()
+                                     End Sub))
+        If bolOwnThread Then Application.DoEvents()
+    End Sub
+
     ''' <summary>A user's click on the ribbon button with this caption in the window.</summary>
     Public Sub ClickButton(Window As Form, Caption As String)
         FindControls(Of Button)(Window, Function(b) b.Text = Caption).Single.PerformClick()

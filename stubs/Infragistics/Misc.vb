@@ -146,16 +146,22 @@ Namespace Infragistics.Win.Misc
         End Property
     End Class
 
-    ''' <summary>Panel whose child controls go into ClientArea.</summary>
+    ''' <summary>Panel whose child controls go into ClientArea. ClientArea takes the panel's size at once, also while
+    ''' layouts are suspended (designer code), so the controls anchored in it keep the places the designer gives them.</summary>
     Public Class UltraPanel
         Inherits Panel
 
         Public Sub New()
-            ClientArea = New Panel() With {.Dock = DockStyle.Fill}
+            ClientArea = New Panel() With {.Dock = DockStyle.Fill, .Bounds = DisplayRectangle}
             Controls.Add(ClientArea)
         End Sub
 
         Public ReadOnly Property ClientArea As Panel
+
+        Protected Overrides Sub OnClientSizeChanged(e As EventArgs)
+            MyBase.OnClientSizeChanged(e)
+            If ClientArea IsNot Nothing Then ClientArea.Bounds = DisplayRectangle
+        End Sub
     End Class
 
     Public Class SplitterDragCompletedEventArgs
