@@ -1025,7 +1025,7 @@ Namespace Infragistics.Win.UltraWinGrid
                 e.Graphics.FillRectangle(b, rect)
             End Using
             TextRenderer.DrawText(e.Graphics, GroupText(g), If(st.Font, View.DefaultCellStyle.Font), rect,
-                                  If(st.ForeColor.IsEmpty, SystemColors.ControlText, st.ForeColor), TextFormatFlags.VerticalCenter Or TextFormatFlags.Left Or TextFormatFlags.EndEllipsis)
+                                  If(st.ForeColor.IsEmpty, SystemColors.ControlText, st.ForeColor), TextFormatFlags.VerticalCenter Or TextFormatFlags.Left Or TextFormatFlags.EndEllipsis Or TextFormatFlags.NoPrefix)
         End Sub
 
         Private Sub ApplyApp(app As Infragistics.Win.Appearance, st As DataGridViewCellStyle)
@@ -1471,6 +1471,30 @@ Namespace Infragistics.Win.UltraWinGrid
             End If
             Return MyBase.ProcessDialogKey(keyData)
         End Function
+
+        ''' <summary>A click takes the keyboard focus, as in the grid (Mono's DataGridView leaves it where it was).</summary>
+        Protected Overrides Sub OnMouseDown(e As MouseEventArgs)
+            If Not Focused AndAlso CanFocus Then Focus()
+            MyBase.OnMouseDown(e)
+        End Sub
+
+        ''' <summary>Text cells show their text as it is (Mono's text cell takes an ampersand for a mnemonic prefix).</summary>
+        Protected Overrides Sub OnCellPainting(e As DataGridViewCellPaintingEventArgs)
+            MyBase.OnCellPainting(e)
+            Dim text As String = TryCast(e.FormattedValue, String)
+            If e.Handled OrElse e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse text Is Nothing OrElse Not text.Contains("&") OrElse
+               Not TypeOf Rows(e.RowIndex).Cells(e.ColumnIndex) Is DataGridViewTextBoxCell OrElse Rows(e.RowIndex).Cells(e.ColumnIndex).IsInEditMode Then Return
+            e.Paint(e.ClipBounds, e.PaintParts And Not DataGridViewPaintParts.ContentForeground)
+            Dim a As Integer = e.CellStyle.Alignment
+            Dim flags As TextFormatFlags = TextFormatFlags.EndEllipsis Or TextFormatFlags.TextBoxControl Or TextFormatFlags.NoPrefix Or
+                If((a And &H444) <> 0, TextFormatFlags.Right, If((a And &H222) <> 0, TextFormatFlags.HorizontalCenter, TextFormatFlags.Left)) Or
+                If(a >= &H100, TextFormatFlags.Bottom, If(a >= &H10, TextFormatFlags.VerticalCenter, TextFormatFlags.Top))
+            Dim p As Padding = e.CellStyle.Padding
+            Dim r As New Rectangle(e.CellBounds.X + p.Left, e.CellBounds.Y + p.Top + 1, e.CellBounds.Width - p.Horizontal - 3, e.CellBounds.Height - p.Vertical - 4)
+            Dim selected As Boolean = (e.State And DataGridViewElementStates.Selected) <> 0
+            TextRenderer.DrawText(e.Graphics, text, e.CellStyle.Font, r, If(selected, e.CellStyle.SelectionForeColor, e.CellStyle.ForeColor), flags)
+            e.Handled = True
+        End Sub
 
         Protected Overrides Function ProcessDataGridViewKey(e As KeyEventArgs) As Boolean
             If Not IsCurrentCellInEditMode AndAlso e.Modifiers = Keys.None Then
