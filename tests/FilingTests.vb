@@ -100,6 +100,55 @@ Public Class FilingTests
         End Try
     End Sub
 
+    ''' <summary>Categories asked on filing (folder UseCategories, a mail without any): the user ticks one in
+    ''' frmSelectCategories and clicks its OK button; the row and the mail get it. The explorer, disabled while the
+    ''' worker's dialog was open, takes clicks again: a click in its folder tree switches the folder.</summary>
+    <Fact>
+    Public Sub CategoryDialog_OkClicked_ExplorerTakesClicksAgain()
+        Dim db As String = CrmSetup.NewDb("catdlg")
+        CrmSetup.Exec(db, "INSERT INTO KATEGORIEN (BEZEICHNUNG, MAILKATEGORIE) VALUES ('Wichtig', 1), ('Intern', 1)")
+        Dim addin As AddinModule = CrmSetup.StartFiling(db, CrmSetup.MailXml("Angebot", CrmSetup.PersonMail, "me@firma.de"))
+        Try
+            Dim fs As New clsFolderSettings(addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderInbox).EntryID)
+            fs("UseCategories") = "1"
+            fs.Save()
+            Dim wnd As Form = addin.OutlookApp.ActiveExplorer().Window
+            Dim mail As Object = CrmSetup.SelectMail(addin, 1)
+            Using New DialogAnswerer(Function(frm) If(TypeOf frm Is frmSelectCategories, TickAndOk(frm, "Intern"), DialogResult.OK))
+                ClickButton(wnd, addin.AdxRibbonButton3.Caption)
+                Assert.True(WaitFor(Function() CrmSetup.Prop(mail, "cRM") IsNot Nothing, 30))
+            End Using
+            Assert.Equal("Intern", mail.Categories)
+            Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM zKATEGORIEN z JOIN KATEGORIEN c ON c.SID_KATEGORIEN = z.RECID_KATEGORIEN " &
+                "JOIN KOMMUNIKATION k ON k.SID_KOMMUNIKATION = z.RECID_KOMMUNIKATION WHERE k.BETREFF = 'Angebot' AND c.BEZEICHNUNG = 'Intern'"))
+
+            Assert.True(wnd.Enabled)
+            Dim sent As Outlook.MAPIFolder = addin.OutlookApp.Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderSentMail)
+            Dim tvw As TreeView = FindControls(Of TreeView)(wnd).Single
+            Dim node As TreeNode = tvw.Nodes(0).Nodes.Cast(Of TreeNode).Single(Function(n) n.Tag Is sent)
+            UserClick(tvw, New Drawing.Point(node.Bounds.X + 5, node.Bounds.Y + node.Bounds.Height \ 2), Sub() tvw.SelectedNode = node)
+            Assert.Equal(sent.EntryID, addin.OutlookApp.ActiveExplorer().CurrentFolder.EntryID)
+        Finally
+            CrmSetup.Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>The user's tick at the category in frmSelectCategories, then a click on its OK button (which hides the
+    ''' dialog); a click that can't reach the button closes the dialog without a choice.</summary>
+    Private Shared Function TickAndOk(Dialog As frmSelectCategories, Category As String) As DialogResult
+        Try
+            Dialog.Invoke(New MethodInvoker(Sub()
+                                                For Each row As Infragistics.Win.UltraWinGrid.UltraGridRow In Dialog.UltraGrid1.Rows
+                                                    If row.Cells("Category").Value.ToString = Category Then row.Cells("Check").Value = True
+                                                Next
+                                            End Sub))
+            UserClick(Dialog.Button3)
+            Return DialogResult.None
+        Catch
+            Return DialogResult.Cancel
+        End Try
+    End Function
+
     ''' <summary>The user's pick in frmSelectcRMRecord: the row of that SID, then OK.</summary>
     Private Shared Function PickRecord(Dialog As frmSelectcRMRecord, Sid As String) As DialogResult
         Dialog.Invoke(New MethodInvoker(Sub()

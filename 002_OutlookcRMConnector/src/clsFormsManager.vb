@@ -261,7 +261,13 @@ Public Class clsFormsManager
     Private Sub Form_VisibleChanged(sender As Object, e As EventArgs)
         Dim objForm As Form = TryCast(sender, Form)
         ' Dialoge werden beim Schließen meist nur verborgen (Hide).
-        If objForm IsNot Nothing AndAlso Not objForm.Visible Then RemoveOpenDialog(objForm)
+        If objForm IsNot Nothing AndAlso Not objForm.Visible Then
+            ' Mono sperrt für einen modalen Dialog alle Fenster (auch Explorer und Inspectoren des UI-Threads) und gibt
+            ' sie erst mit FormClosed wieder frei, das nur mit einem DialogResult kommt: ein nur verborgener Dialog
+            ' endet daher wie in .NET mit Cancel.
+            If objForm.Modal AndAlso objForm.DialogResult = DialogResult.None Then objForm.DialogResult = DialogResult.Cancel
+            RemoveOpenDialog(objForm)
+        End If
     End Sub
 
     Private Sub Form_FormClosed(sender As Object, e As FormClosedEventArgs)
