@@ -144,8 +144,9 @@ Public Class MailPaneTests
     End Sub
 
     ''' <summary>Categories (folder UseCategories): filing takes over the mail's own category without asking; the
-    ''' pane's categories tab shows it checked; swapping the checks and Assign swaps the assignment in the cRM and
-    ''' on the mail. Two mails selected, one with the category: that row stays open (marked).</summary>
+    ''' pane's categories tab (the mail still selected) shows it checked; swapping the checks with clicks and Assign
+    ''' swaps the assignment in the cRM and on the mail. Two mails selected, one with the category: that row stays
+    ''' open (marked).</summary>
     <Fact>
     Public Sub Categories_TakenOnFiling_PaneSwapsThem()
         Dim db As String = CrmSetup.NewDb("cat")
@@ -156,17 +157,18 @@ Public Class MailPaneTests
             fs("UseCategories") = "1"
             fs.Save()
             Dim mail As Object = CrmSetup.SelectMail(addin, 1)
+            Dim pane As ADXOlForm_MailAssignment = FindControls(Of ADXOlForm_MailAssignment)(addin.OutlookApp.ActiveExplorer().Window).Single
+            Dim fnCat As Func(Of String, UltraGridRow) = Function(name) pane.grdCategories.Rows.Cast(Of UltraGridRow).FirstOrDefault(Function(r) r.Cells("Category").Value.ToString = name)
+            Assert.True(WaitFor(Function() fnCat("Intern") IsNot Nothing, 20))
             CrmSetup.FileMail(addin, DialogResult.OK, Function() CrmSetup.Prop(mail, "cRM") IsNot Nothing)
             Dim strAssigned As String = "SELECT COUNT(*) FROM zKATEGORIEN z JOIN KATEGORIEN c ON c.SID_KATEGORIEN = z.RECID_KATEGORIEN JOIN KOMMUNIKATION k ON k.SID_KOMMUNIKATION = z.RECID_KOMMUNIKATION WHERE k.BETREFF = 'Angebot' AND c.BEZEICHNUNG = @p0"
             Assert.Equal(1, CrmSetup.Count(db, strAssigned, "Wichtig"))
 
-            CrmSetup.SelectMail(addin, 2)
-            CrmSetup.SelectMail(addin, 1)
-            Dim pane As ADXOlForm_MailAssignment = FindControls(Of ADXOlForm_MailAssignment)(addin.OutlookApp.ActiveExplorer().Window).Single
-            Dim fnCat As Func(Of String, UltraGridRow) = Function(name) pane.grdCategories.Rows.Cast(Of UltraGridRow).FirstOrDefault(Function(r) r.Cells("Category").Value.ToString = name)
             Assert.True(WaitFor(Function() fnCat("Intern") IsNot Nothing AndAlso True.Equals(fnCat("Wichtig").Cells("Check").Value) AndAlso False.Equals(fnCat("Intern").Cells("Check").Value), 20))
-            fnCat("Wichtig").Cells("Check").Value = False
-            fnCat("Intern").Cells("Check").Value = True
+            ' the tri-state check box: checked, open, unchecked
+            ClickCheck(pane, "Wichtig")
+            ClickCheck(pane, "Wichtig")
+            ClickCheck(pane, "Intern")
             pane.btnAssign.PerformClick()
             Assert.Equal(0, CrmSetup.Count(db, strAssigned, "Wichtig"))
             Assert.Equal(1, CrmSetup.Count(db, strAssigned, "Intern"))
@@ -263,6 +265,13 @@ Public Class MailPaneTests
     Private Shared Sub Raise(Ctl As Control, Method As String, Args As EventArgs)
         Ctl.GetType().GetMethod(Method, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {Args.GetType}, Nothing).Invoke(Ctl, {Args})
         Application.DoEvents()
+    End Sub
+
+    ''' <summary>A user's click on the check box of a category row.</summary>
+    Private Shared Sub ClickCheck(Pane As ADXOlForm_MailAssignment, Name As String)
+        Dim view As DataGridView = FindControls(Of DataGridView)(Pane.grdCategories).Single
+        Dim r As DataGridViewRow = view.Rows.Cast(Of DataGridViewRow).Single(Function(x) x.Cells("Category").Value.ToString = Name)
+        Raise(view, "OnCellMouseClick", New DataGridViewCellMouseEventArgs(view.Columns("Check").Index, r.Index, 5, 5, New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)))
     End Sub
 
     Private Shared Function Added(Pane As ADXOlForm_MailAssignment, Name As String) As UltraGridRow

@@ -331,6 +331,7 @@ Namespace AddinExpress.OL
 
         Private m_state As ADXRegionState = ADXRegionState.Normal
         Private m_wantVisible As Boolean = True
+        Private m_enabled As Boolean = True
         Private m_frame As Panel
         Private m_header As Label
         Private m_alwaysHeader As Boolean
@@ -340,6 +341,18 @@ Namespace AddinExpress.OL
         Public Property FolderObj As Object
         Public Property ExplorerObj As Object
         Public Property InspectorObj As Object
+
+        ''' <summary>The form's own state: in Outlook a pane is a window of its own, which stays enabled while a modal
+        ''' dialog disables the window around it (under Mono a dialog of any thread disables the explorer).</summary>
+        Public Shadows Property Enabled As Boolean
+            Get
+                Return m_enabled
+            End Get
+            Set(value As Boolean)
+                m_enabled = value
+                MyBase.Enabled = value
+            End Set
+        End Property
 
         Public Property RegionState As ADXRegionState
             Get

@@ -286,10 +286,10 @@ Namespace Microsoft.Office.Interop.Outlook
             If objWindow IsNot Nothing Then objWindow.ShowSelection()
         End Sub
 
-        ''' <summary>Replaces the selection; SelectionChange when it differs.</summary>
-        Friend Sub SetSelection(items As List(Of Object))
+        ''' <summary>Replaces the selection; SelectionChange when it differs or, as in Outlook, when a selected item was saved (Changed).</summary>
+        Friend Sub SetSelection(items As List(Of Object), Optional changed As Object = Nothing)
             SyncLock lstSelection
-                If items.Count = lstSelection.Count AndAlso items.All(Function(i) lstSelection.Contains(i)) Then Return
+                If items.Count = lstSelection.Count AndAlso items.All(Function(i) lstSelection.Contains(i)) AndAlso Not items.Contains(changed) Then Return
                 lstSelection.Clear()
                 lstSelection.AddRange(items)
             End SyncLock

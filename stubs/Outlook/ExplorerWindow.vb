@@ -173,8 +173,8 @@ Namespace Microsoft.Office.Interop.Outlook
             If InvokeRequired Then BeginInvoke(action) Else action()
         End Sub
 
-        Private Sub Store_ItemsChanged(folder As MAPIFolder)
-            If folder Is objExplorer.CurrentFolder Then RunOnUI(AddressOf FillList)
+        Private Sub Store_ItemsChanged(folder As MAPIFolder, item As StoreItem)
+            If folder Is objExplorer.CurrentFolder Then RunOnUI(Sub() FillList(item))
         End Sub
 
         Private Sub Store_FoldersChanged()
@@ -304,7 +304,8 @@ Namespace Microsoft.Office.Interop.Outlook
 
 #Region "Item list"
 
-        Private Sub FillList()
+        ''' <summary>Lists the current folder's items; a saved item (Changed) that is selected is reported again.</summary>
+        Private Sub FillList(Optional changed As StoreItem = Nothing)
             Dim folder As MAPIFolder = objExplorer.CurrentFolder
             Text = folder.Name & " - Outlook"
             Dim selected As List(Of Object) = objExplorer.Selection.Cast(Of Object).ToList
@@ -336,7 +337,7 @@ Namespace Microsoft.Office.Interop.Outlook
             Next
             lvwItems.EndUpdate()
             bolFilling = False
-            objExplorer.SetSelection(still)
+            objExplorer.SetSelection(still, changed)
         End Sub
 
         Private Shared Function ColumnTexts(item As StoreItem, folderType As OlItemType) As String()

@@ -367,7 +367,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend Sub OnItemChange(item As StoreItem)
             objFolder.Store.Notify(Sub()
                                        RaiseEvent ItemChange(item)
-                                       objFolder.Store.NotifyItems(objFolder)
+                                       objFolder.Store.NotifyItems(objFolder, item)
                                    End Sub)
         End Sub
 

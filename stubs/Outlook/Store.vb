@@ -34,7 +34,7 @@ Namespace Microsoft.Office.Interop.Outlook
         Friend ReadOnly ItemIndex As New Dictionary(Of String, StoreItem)(StringComparer.OrdinalIgnoreCase)
 
         ''' <summary>Raised after items of a folder were added, changed or removed (the windows listen).</summary>
-        Friend Event ItemsChanged(folder As MAPIFolder)
+        Friend Event ItemsChanged(folder As MAPIFolder, item As StoreItem)
         ''' <summary>Raised after a folder was added, renamed, moved or removed.</summary>
         Friend Event FoldersChanged()
 
@@ -172,8 +172,8 @@ Namespace Microsoft.Office.Interop.Outlook
             End If
         End Sub
 
-        Friend Sub NotifyItems(folder As MAPIFolder)
-            RaiseEvent ItemsChanged(folder)
+        Friend Sub NotifyItems(folder As MAPIFolder, Optional item As StoreItem = Nothing)
+            RaiseEvent ItemsChanged(folder, item)
         End Sub
 
         Friend Sub NotifyFolders()
