@@ -7,8 +7,8 @@ Public Class OptionsTests
         NewProcess()
     End Sub
 
-    ''' <summary>From the ribbon: the stand-in's databases listed, one picked, the connection tested; the database and the
-    ''' SQL login mode are read back at the next start.</summary>
+    ''' <summary>From the ribbon: the SQL login picked, the stand-in's databases listed, one picked, the connection tested;
+    ''' the database and the SQL login mode are read back at the next start.</summary>
     <Fact>
     Public Sub Ribbon_PickDatabaseTestConnection_ReadBackAtNextStart()
         Dim db As String = CrmSetup.NewDb("opt")
@@ -18,6 +18,8 @@ Public Class OptionsTests
         Using d As New DialogAnswerer(Function(f) If(TypeOf f Is frmOptions, DialogResult.None, DialogResult.OK))
             OnModal(Of frmOptions)(Sub() ClickButton(addin.OutlookApp.ActiveExplorer().Window, addin.AdxRibbonButton9.Caption),
                 Sub(frm)
+                    ' the SQL login picked by its option's circle
+                    UserClick(frm.rbAuth_SQL_Net, New Drawing.Point(6, frm.rbAuth_SQL_Net.Height \ 2), Sub() frm.rbAuth_SQL_Net.Checked = True)
                     Dim cmbDb As ComboBox = Named(Of ComboBox)(frm, "cmbDatabase_Net")
                     Assert.Contains(db, cmbDb.Items.Cast(Of String))
                     cmbDb.SelectedIndex = cmbDb.Items.IndexOf(db)

@@ -57,7 +57,8 @@ Friend Module TestHost
     End Function
 
     ''' <summary>A user's mouse click on Target, at At in it (else its middle), on the window's thread: the window shows
-    ''' Target at that point (within the bounds of the window and of every parent, no other control over it) and lets
+    ''' Target at that point (within the bounds of the window and of every parent, no other control over it, also on
+    ''' the screen) and lets
     ''' it take the click (enabled); then Click (else the button's click).</summary>
     Public Sub UserClick(Target As Control, Optional At As Drawing.Point? = Nothing, Optional Click As Action = Nothing)
         Dim wnd As Control = Target.TopLevelControl
@@ -70,11 +71,33 @@ Friend Module TestHost
                                              hit = hit.GetChildAtPoint(hit.PointToClient(pt), GetChildAtPointSkip.Invisible)
                                          Loop
                                          Assert.True(hit Is Target, Target.Name & " is not shown at its place")
+                                         hit = ShownAt(pt)
+                                         Do While hit IsNot Target AndAlso hit IsNot Nothing
+                                             hit = hit.Parent
+                                         Loop
+                                         Assert.True(hit Is Target, Target.Name & " lies under another control's window")
                                          Assert.True(Target.Enabled, Target.Name & " takes no clicks")
                                          If Click IsNot Nothing Then Click() Else DirectCast(Target, IButtonControl).PerformClick()
                                      End Sub))
         If bolOwnThread Then Application.DoEvents()
     End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11" (Name As IntPtr) As IntPtr
+    Private Declare Function XCloseDisplay Lib "libX11" (Display As IntPtr) As Integer
+    Private Declare Function XDefaultRootWindow Lib "libX11" (Display As IntPtr) As IntPtr
+    Private Declare Function XTranslateCoordinates Lib "libX11" (Display As IntPtr, Src As IntPtr, Dest As IntPtr, X As Integer, Y As Integer, ByRef DestX As Integer, ByRef DestY As Integer, ByRef Child As IntPtr) As Boolean
+
+    ''' <summary>The control whose window the X server shows at a point of the screen (under Mono each control has
+    ''' a window of its own, stacked as Mono made them).</summary>
+    Private Function ShownAt(Pt As Drawing.Point) As Control
+        Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
+        Dim root As IntPtr = XDefaultRootWindow(display), wnd As IntPtr = root, child As IntPtr, x, y As Integer
+        Do While XTranslateCoordinates(display, root, wnd, Pt.X, Pt.Y, x, y, child) AndAlso child <> IntPtr.Zero
+            wnd = child
+        Loop
+        XCloseDisplay(display)
+        Return Control.FromChildHandle(wnd)
+    End Function
 
     ''' <summary>A user's click on the ribbon button with this caption in the window.</summary>
     Public Sub ClickButton(Window As Form, Caption As String)

@@ -155,6 +155,19 @@ Namespace Infragistics.Win.UltraWinToolTip
                 Dim title As String = If(info.ToolTipTitle, If(ToolTipTitle, ""))
                 text = If(title.Length > 0, title & vbCrLf, "") & info.DisplayText
             End If
+            ' Mono's ToolTip finds a control that has its window through its parent's window, which it creates: a
+            ' window made that early (the designer code) leaves the parent's controls stacked by creation, not as
+            ' the form orders them (one covering the next). Such a control gets its tip once the parent has its window.
+            If control.IsHandleCreated AndAlso control.Parent IsNot Nothing AndAlso Not control.Parent.IsHandleCreated Then
+                Dim parent As Control = control.Parent
+                Dim onParent As EventHandler = Nothing
+                onParent = Sub()
+                               RemoveHandler parent.HandleCreated, onParent
+                               Refresh(control)
+                           End Sub
+                AddHandler parent.HandleCreated, onParent
+                Return
+            End If
             _tip.SetToolTip(control, text)
         End Sub
 
