@@ -103,24 +103,8 @@ Public Class MailPaneTests
     <Fact>
     Public Sub Links_SubjectLinksOnFiling_PaneSearchReassigns()
         Dim db As String = CrmSetup.NewDb("link")
-        CrmSetup.Exec(db, "SELECT 1")
-        CrmSetup.Exec(db, "CREATE TABLE PROJEKTE (SID_PROJEKTE uniqueidentifier NOT NULL DEFAULT (newid()) PRIMARY KEY, PROJEKTNR nvarchar(20) NULL, BEZEICHNUNG nvarchar(100) NULL, RECID_FIRMEN uniqueidentifier NULL, RECID_PERSONEN uniqueidentifier NULL)")
-        CrmSetup.Exec(db, "ALTER TABLE KOMMUNIKATION ADD RECID_PROJEKTE uniqueidentifier NULL")
-        Dim addin As AddinModule = CrmSetup.StartFiling(db, CrmSetup.MailXml("Angebot [X:P-100]", CrmSetup.PersonMail, "me@firma.de"), CrmSetup.MailXml("Frage", "info@kunde.de", "me@firma.de"))
+        Dim addin As AddinModule = StartWithProjects(db)
         Try
-            CrmSetup.Exec(db, "INSERT INTO PROJEKTE (PROJEKTNR, BEZEICHNUNG, RECID_PERSONEN) SELECT 'P-100', 'Umbau', SID_PERSONEN FROM PERSONEN WHERE NAME = 'Muster'")
-            CrmSetup.Exec(db, "INSERT INTO PROJEKTE (PROJEKTNR, BEZEICHNUNG, RECID_FIRMEN) SELECT 'P-200', 'Wartung', SID_FIRMEN FROM FIRMEN WHERE FIRMA = 'Kunde GmbH'")
-            With objConnector.Settings
-                .KOMM_SID_Link(1) = "RECID_PROJEKTE"
-                .LINK_Name_Plural(1) = "Projekte"
-                .LINK_Name_Singular(1) = "Projekt"
-                .LINK_Main_Table(1) = "PROJEKTE"
-                .LINK_Main_ID(1) = "SID_PROJEKTE"
-                .LINK_Identifier(1) = "PROJEKTNR"
-                .LINK_Info1(1) = "BEZEICHNUNG"
-                .LINK_PERSID(1) = "RECID_PERSONEN"
-                .LINK_FIRMID(1) = "RECID_FIRMEN"
-            End With
             Dim mail As Object = CrmSetup.SelectMail(addin, 1)
             CrmSetup.FileMail(addin, DialogResult.OK, Function() CrmSetup.Prop(mail, "cRM") IsNot Nothing)
             Dim strLinked As String = "SELECT COUNT(*) FROM KOMMUNIKATION k JOIN PROJEKTE l ON l.SID_PROJEKTE = k.RECID_PROJEKTE WHERE k.BETREFF LIKE 'Angebot%' AND l.PROJEKTNR = @p0"
@@ -138,6 +122,26 @@ Public Class MailPaneTests
             pane.btnAssign.PerformClick()
             Assert.Equal(1, CrmSetup.Count(db, strLinked, "P-200"))
             Assert.Equal(0, CrmSetup.Count(db, strLinked, "P-100"))
+        Finally
+            CrmSetup.Finish(addin)
+        End Try
+    End Sub
+
+    ''' <summary>Job 31 on filing: with 'ask for appointments/tasks on filing', the dialog after filing saves a task
+    ''' that takes the links of the mail's row (its project).</summary>
+    <Fact>
+    Public Sub Links_TaskAfterFiling_TakesMailsProject()
+        Dim db As String = CrmSetup.NewDb("linktask")
+        Dim addin As AddinModule = StartWithProjects(db)
+        Try
+            objConnector.Settings.MailTasks_AskOnDump = True
+            CrmSetup.SelectMail(addin, 1)
+            Using New DialogAnswerer(Function(f) If(TypeOf f Is frmAssignApptTask, SaveTask(f), DialogResult.OK))
+                ClickButton(addin.OutlookApp.ActiveExplorer().Window, addin.AdxRibbonButton3.Caption)
+                Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE RECID_KOMMUNIKATION IS NOT NULL") > 0, 30))
+            End Using
+            Assert.Equal(1, CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION t JOIN KOMMUNIKATION m ON m.SID_KOMMUNIKATION = t.RECID_KOMMUNIKATION " &
+                                               "JOIN PROJEKTE l ON l.SID_PROJEKTE = m.RECID_PROJEKTE WHERE t.RECID_PROJEKTE = m.RECID_PROJEKTE AND l.PROJEKTNR = 'P-100'"))
         Finally
             CrmSetup.Finish(addin)
         End Try
@@ -228,6 +232,29 @@ Public Class MailPaneTests
             CrmSetup.Finish(addin)
         End Try
     End Sub
+
+    ''' <summary>Filing started on a cRM with a project table as link 1 (model 0): P-100 of the person, P-200 of
+    ''' the company; mail 1 names P-100 in its subject.</summary>
+    Private Shared Function StartWithProjects(Db As String) As AddinModule
+        CrmSetup.Exec(Db, "SELECT 1")
+        CrmSetup.Exec(Db, "CREATE TABLE PROJEKTE (SID_PROJEKTE uniqueidentifier NOT NULL DEFAULT (newid()) PRIMARY KEY, PROJEKTNR nvarchar(20) NULL, BEZEICHNUNG nvarchar(100) NULL, RECID_FIRMEN uniqueidentifier NULL, RECID_PERSONEN uniqueidentifier NULL)")
+        CrmSetup.Exec(Db, "ALTER TABLE KOMMUNIKATION ADD RECID_PROJEKTE uniqueidentifier NULL")
+        Dim addin As AddinModule = CrmSetup.StartFiling(Db, CrmSetup.MailXml("Angebot [X:P-100]", CrmSetup.PersonMail, "me@firma.de"), CrmSetup.MailXml("Frage", "info@kunde.de", "me@firma.de"))
+        CrmSetup.Exec(Db, "INSERT INTO PROJEKTE (PROJEKTNR, BEZEICHNUNG, RECID_PERSONEN) SELECT 'P-100', 'Umbau', SID_PERSONEN FROM PERSONEN WHERE NAME = 'Muster'")
+        CrmSetup.Exec(Db, "INSERT INTO PROJEKTE (PROJEKTNR, BEZEICHNUNG, RECID_FIRMEN) SELECT 'P-200', 'Wartung', SID_FIRMEN FROM FIRMEN WHERE FIRMA = 'Kunde GmbH'")
+        With objConnector.Settings
+            .KOMM_SID_Link(1) = "RECID_PROJEKTE"
+            .LINK_Name_Plural(1) = "Projekte"
+            .LINK_Name_Singular(1) = "Projekt"
+            .LINK_Main_Table(1) = "PROJEKTE"
+            .LINK_Main_ID(1) = "SID_PROJEKTE"
+            .LINK_Identifier(1) = "PROJEKTNR"
+            .LINK_Info1(1) = "BEZEICHNUNG"
+            .LINK_PERSID(1) = "RECID_PERSONEN"
+            .LINK_FIRMID(1) = "RECID_FIRMEN"
+        End With
+        Return addin
+    End Function
 
     ''' <summary>The user's choice in frmAssignApptTask: type task, Save and close.</summary>
     Private Shared Function SaveTask(Dialog As frmAssignApptTask) As DialogResult

@@ -592,6 +592,7 @@ Public Class frmAssignApptTask
                 'add links
                 If lstMailLinks Is Nothing Then
                     ' Reads the links of the communication record identified by strSID_K.
+                    lstMailLinks = New List(Of String)
                     LoadMailLinks(strSID_K)
                 End If
 
