@@ -58,8 +58,7 @@ Friend Module TestHost
 
     ''' <summary>A user's mouse click on Target, at At in it (else its middle), on the window's thread: the window shows
     ''' Target at that point (within the bounds of the window and of every parent, no other control over it, also on
-    ''' the screen) and lets
-    ''' it take the click (enabled); then Click (else the button's click).</summary>
+    ''' the screen) and lets it take the click (enabled); then Click (else the button's click).</summary>
     Public Sub UserClick(Target As Control, Optional At As Drawing.Point? = Nothing, Optional Click As Action = Nothing)
         Dim wnd As Control = Target.TopLevelControl
         Dim bolOwnThread As Boolean = Not wnd.InvokeRequired
