@@ -172,7 +172,11 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
         ' grid and Outlook work below runs there while the watcher thread waits.
         If Me.InvokeRequired Then
             Dim d = Sub() ConnectContact()
-            Me.Invoke(d)
+            Try
+                Me.Invoke(d)
+            Catch ex As Exception
+                objLogger.Write(ex, "", Thread.CurrentThread.ManagedThreadId.ToString)
+            End Try
         Else
             ' This Static local is kept per instance. A call that arrives while a run is in
             ' progress only logs and returns, so clearing and refilling the lists and grid never
@@ -181,6 +185,7 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
 
             If IsWorking = False Then
                 IsWorking = True
+                Try
 
                 Me.RegionState = ADXRegionState.Minimized
                 lstContactSIDs.Clear()
@@ -250,10 +255,12 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
                     End If
                 End If
 
+                Finally
                 ' The inspector is cleared after every run so the next run reads InspectorObj
                 ' again.
                 objInspector = Nothing
                 IsWorking = False
+                End Try
             Else
                 objLogger.Write("Skipped display update because already working",
                         UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_LEVEL_MESSAGE, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString)
