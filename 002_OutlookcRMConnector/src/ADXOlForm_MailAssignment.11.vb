@@ -163,7 +163,7 @@ Partial Public Class ADXOlForm_MailAssignment
                     FieldName = objConnector.Settings.KOMM_SID
                     ViewNumber = objConnector.Settings.cRM_CommView
 
-                Case objConnector.Settings.Table_EMP
+                Case objConnector.Settings.Table_EMP.ToUpper
                     FieldName = GetEmpRelFieldByValue(SID)
 
                 Case Else
