@@ -168,6 +168,7 @@ Partial Public Class ADXOlForm_MailAssignment
         Catch threx As System.Threading.ThreadAbortException
             Exit Sub
         Catch ex As System.Exception
+            objLogger.Write(ex, "", Thread.CurrentThread.ManagedThreadId.ToString())
             Exit Sub
         End Try
     End Sub
