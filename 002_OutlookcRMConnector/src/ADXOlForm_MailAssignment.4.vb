@@ -33,6 +33,7 @@ Partial Public Class ADXOlForm_MailAssignment
             objLogger.Write("Current mail/folder selection change-event occured", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
             If bolWorking = False Then
                 bolWorking = True
+                Try
                 ' Close the search drop-down before its underlying data is cleared or replaced.
                 Me.uddbSearch.CloseUp()
                 objLogger.Write("Starting event handling loop...", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
@@ -75,6 +76,7 @@ Partial Public Class ADXOlForm_MailAssignment
                                     bolShowCategories = True
                                     Me.UltraTabControl1.Tabs("Categories").Visible = True
                                 Else
+                                    bolShowCategories = False
                                     Me.UltraTabControl1.Tabs("Categories").Visible = False
                                 End If
                                 ' If the selection cannot be read, the count is 0 and the
@@ -316,7 +318,9 @@ Partial Public Class ADXOlForm_MailAssignment
                         Me.Visible = False
                     End If
                 Loop Until bolSelChange = False
-                bolWorking = False
+                Finally
+                    bolWorking = False
+                End Try
             Else
                 objLogger.Write("Skipped display update because already working", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
             End If
