@@ -246,6 +246,7 @@ Partial Public Class ADXOlForm_MailAssignment
                         Else
                             Query = Query & vbNewLine _
                                 & "ORDER BY f.[" & .FIRM_PLZ & "]"
+                            HadOrdered = True
                         End If
                     End If
                     If .FIRM_Ort.Length > 0 Then
