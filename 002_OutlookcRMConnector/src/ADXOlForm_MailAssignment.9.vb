@@ -92,7 +92,7 @@ Partial Public Class ADXOlForm_MailAssignment
             ' and can be unchecked.
             For Each objMailLink As MailLink In lstMailLinks
                 Dim strSID As String = String.Empty
-                If objConnector.Settings.LINK_Sub_Table(objMailLink.LinkIndex).Trim.Length = 0 Then
+                If objConnector.Settings.LINK_Model(objMailLink.LinkIndex) = 0 Then
                     strSID = objConnector.Settings.LINK_Main_Table(objMailLink.LinkIndex) & objMailLink.LinkSID
                 Else
                     strSID = objConnector.Settings.LINK_Sub_Table(objMailLink.LinkIndex) & objMailLink.LinkSID
