@@ -31,6 +31,10 @@ Public Class ADXOlForm_ReportDetails
         End With
     End Sub
 
+    Private Sub ADXOlForm_ReportDetails_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     Private Sub ADXOlForm_ReportDetails_ADXBeforeFormShow() Handles MyBase.ADXBeforeFormShow
         Me.BackColor = modConnector.objOLAddinModule.ThemeBackColor
         Me.RegionState = AddinExpress.OL.ADXRegionState.Hidden
@@ -363,6 +367,8 @@ Public Class ADXOlForm_ReportDetails
                 End With
             Catch ex As Exception
                 objLogger.Write(ex, "", System.Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+            Finally
+                objSQL_Reader.Dispose()
             End Try
         End If
     End Sub
