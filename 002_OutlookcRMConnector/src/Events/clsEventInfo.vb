@@ -91,11 +91,10 @@ Namespace Events
             End Get
             Set(ByVal value As String)
 
-                ' A null value throws here. "EMAIL" maps to Unspecified, the same as unknown
-                ' names.
+                ' A null value throws here. Unknown names map to Unspecified.
                 Select Case value.ToUpper
                     Case "EMAIL"
-                        DataType = EventDataType.Unspecified
+                        DataType = EventDataType.Mail
                     Case "CONTACT"
                         DataType = EventDataType.Contact
                     Case "APPOINTMENT"
@@ -124,9 +123,9 @@ Namespace Events
                            CStr(CInt([Enum].Parse(GetType(modConnector.EventActionType), CStr(ActionType)))) & "|"
 
                     If Source = EventSource.cRM Then
-                        ' This reads the field directly, so a derived table name appears in the
-                        ' key only after the TableName getter has run once.
-                        MyEventKey &= strTableName & "|" & GUID.ToString
+                        ' This reads the TableName property, so a derived table name is always
+                        ' part of the key.
+                        MyEventKey &= TableName & "|" & GUID.ToString
                     Else
                         MyEventKey &= FolderID & "|" & EntryID
                     End If
@@ -158,7 +157,7 @@ Namespace Events
 
             If Me.DataType = eI.DataType Then
                 If Me.Source = EventSource.cRM Then
-                    If Me.strTableName = eI.TableName And Me.GUID = eI.GUID Then
+                    If Me.TableName = eI.TableName And Me.GUID = eI.GUID Then
                         blnRet = True
                     End If
                 Else
