@@ -93,7 +93,7 @@ Public Class Installer
         If group Is Nothing Then
 
             Dim fullTrust As PermissionSet = New NamedPermissionSet(Me.permissionSetName)
-            Dim membershipCondition As IMembershipCondition = New ApplicationDirectoryMembershipCondition()
+            Dim membershipCondition As IMembershipCondition = New UrlMembershipCondition(Me.InstallDirectory)
 
             ' Assign the grant set to the membership condition and create the code group
             Dim grantPermissions As PolicyStatement = New PolicyStatement(fullTrust)
