@@ -56,6 +56,9 @@ Public Class ProjectWatchDog
                         Next
                     End If
                 Finally
+                    For Instance = 0 To Threats.Length - 1
+                        Threats(Instance).Dispose()
+                    Next
                     Threats = Nothing
                 End Try
                 If ActCount <> LastCount Then
