@@ -47,12 +47,14 @@ Public Class TableWatchDog
       End With
 
 
+      Try
       System.Threading.Thread.Sleep(SleepMilliSeconds)
 
       While True
         TestResult = False
 
         Dim objReader As SqlClient.SqlDataReader = Nothing
+        Dim dtCheckTime As Date
 
         ' Each pass waits this extra 100 ms on top of the interval.
         System.Threading.Thread.Sleep(100)
@@ -70,7 +72,7 @@ Public Class TableWatchDog
 
             ' The new check time is taken before the query runs, so a row changed while the query
             ' is in flight falls into the next window and is reported again rather than missed.
-            Me.LastCheckTime = Now()
+            dtCheckTime = Now()
             .Prepare()
             objReader = .ExecuteReader(CommandBehavior.SingleRow)
           End With
@@ -86,6 +88,7 @@ Public Class TableWatchDog
               .Close()
             End With
             objReader = Nothing
+            Me.LastCheckTime = dtCheckTime
 
             If TestResult = True And CallbackAddress IsNot Nothing Then
               ' The callback runs on the watcher thread, so the next check waits until it returns.
@@ -95,6 +98,7 @@ Public Class TableWatchDog
         Catch oThread As Threading.ThreadAbortException
           ' The loop has no other exit, so stopping the watcher means aborting its thread.
           ThreadAborted = True
+          Threading.Thread.ResetAbort()
           Exit While
         Catch ex As SqlException
           ' Errors are logged and polling continues at the same interval.
@@ -103,6 +107,7 @@ Public Class TableWatchDog
           modStandard.objLogger.Write(ex, "", System.Threading.Thread.CurrentThread.ManagedThreadId.ToString())
         Finally
           If Not (objReader Is Nothing) Then
+            If Not objReader.IsClosed Then objReader.Close()
             objReader = Nothing
           End If
         End Try
@@ -112,6 +117,10 @@ Public Class TableWatchDog
           System.Threading.Thread.Sleep(SleepMilliSeconds)
         End If
       End While
+      Catch oThread As Threading.ThreadAbortException
+        ' An abort that lands in a wait outside the inner Try ends here, so the connection is still closed.
+        Threading.Thread.ResetAbort()
+      End Try
 
       objConnection.DisConnect()
     End If
