@@ -7,7 +7,7 @@ Public Class clsCategories
 
   Public Sub New()
     colCategories = New Collection From {
-      {"cRM"}
+      {"cRM", "cRM"}
     }
   End Sub
 
@@ -81,7 +81,7 @@ Public Class clsCategories
     If Category.Trim.Length > 0 Then
       If Not colCategories.Contains(Category) Then
         ' Each name is its own key, so Contains matches names without regard to case.
-        colCategories.Add(Category, Category, Position)
+        colCategories.Add(Category, Category, If(colCategories.Count > 0, CObj(Position), Nothing))
       Else
         ' A name already present moves to the front instead of being duplicated; the setter
         ' removes it before adding, so this does not recurse.
