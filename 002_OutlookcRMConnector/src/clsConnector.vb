@@ -674,8 +674,6 @@ Public Class clsConnector : Implements IDisposable
                         Next
                     Catch ex As Exception
                         objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
-                    Finally
-                        objExplorer = Nothing
                     End Try
                 End If
             End If
@@ -827,7 +825,10 @@ Public Class clsConnector : Implements IDisposable
         ' are ignored.
         With Me.colOLEventObjects
             If .Contains(Folder_ID) = False Then
-                .Add(GetNewFolderItemsEventObject(Folder_ID), Folder_ID)
+                Dim EventObj As clsEvents_Items = GetNewFolderItemsEventObject(Folder_ID)
+                If EventObj Is Nothing = False Then
+                    .Add(EventObj, Folder_ID)
+                End If
             End If
         End With
     End Sub
