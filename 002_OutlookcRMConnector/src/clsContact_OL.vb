@@ -1170,6 +1170,9 @@ Public Class clsContact_OL
                                 If Has_Company Then
                                     .Business2TelephoneNumber = strBusinessPhone_C
                                     .Email2Address = strEmailAddress_C
+                                Else
+                                    .Business2TelephoneNumber = ""
+                                    .Email2Address = ""
                                 End If
 
                                 .WebPage = strWebpage_P
@@ -1488,9 +1491,9 @@ Public Class clsContact_OL
                     ' The change flag is cleared only on success, so a failed save is retried on
                     ' the next pass. bolCompanyDataChanged is not cleared here.
                     bolDataChanged = False
-                    objLogger.Write("Contact saved, EntryID = " & objContact.EntryID.ToString, Log.UNILOG_MSGLEVEL.UNILOG_MESSAGE, System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodInfo.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+                    objLogger.Write("Contact saved, EntryID = " & strEntryID, Log.UNILOG_MSGLEVEL.UNILOG_MESSAGE, System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodInfo.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 Else
-                    objLogger.Write("Failed to save contact, EntryID = " & objContact.EntryID.ToString, Log.UNILOG_MSGLEVEL.UNILOG_ERROR, System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodInfo.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+                    objLogger.Write("Failed to save contact, EntryID = " & strEntryID, Log.UNILOG_MSGLEVEL.UNILOG_ERROR, System.Reflection.MethodInfo.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodInfo.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                 End If
             End If
         Else
@@ -1656,8 +1659,8 @@ Public Class clsContact_OL
                     strNotes_C = ""
                 End If
 
-                If strNotes_P.EndsWith(vbNewLine) Then strNotes_P = strNotes_P.Substring(0, strNotes_P.LastIndexOf(vbNewLine) - 1).Trim
-                If strNotes_C.EndsWith(vbNewLine) Then strNotes_C = strNotes_C.Substring(0, strNotes_C.LastIndexOf(vbNewLine) - 1).Trim
+                If strNotes_P.EndsWith(vbNewLine) Then strNotes_P = strNotes_P.Substring(0, strNotes_P.LastIndexOf(vbNewLine)).Trim
+                If strNotes_C.EndsWith(vbNewLine) Then strNotes_C = strNotes_C.Substring(0, strNotes_C.LastIndexOf(vbNewLine)).Trim
                 datLastEdit = .LastModificationTime
                 strEntryID = .EntryID.ToString
 
