@@ -91,14 +91,16 @@ Public Class clsDumpMail
         ' Drops the link arrays, closes the shared reader and releases the Outlook item. A second
         ' call only sets disposedValue again.
         If Not Me.disposedValue Then
-            For Each objLink As clsLinkConfig In colMailLinks
-                objLink.Rec_LinkNames = Nothing
-                objLink.Rec_MainSIDs = Nothing
-                objLink.Rec_SubSIDs = Nothing
-                objLink.ResultStates = Nothing
-            Next
-            colMailLinks.Clear()
-            colMailLinks = Nothing
+            If Not colMailLinks Is Nothing Then
+                For Each objLink As clsLinkConfig In colMailLinks
+                    objLink.Rec_LinkNames = Nothing
+                    objLink.Rec_MainSIDs = Nothing
+                    objLink.Rec_SubSIDs = Nothing
+                    objLink.ResultStates = Nothing
+                Next
+                colMailLinks.Clear()
+                colMailLinks = Nothing
+            End If
 
             If Not objDbReader Is Nothing Then
                 Try : objDbReader.Close()
@@ -159,6 +161,7 @@ Public Class clsDumpMail
                                 objMail = New clsMailItem(objMailItem)
                             End If
                         Catch ex As Exception
+                            objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString())
                             If Not objMail Is Nothing Then objMail.Dispose()
                         End Try
 
@@ -323,7 +326,7 @@ Public Class clsDumpMail
                                                                     bolReturn = True
                                                                 End If
                                                             Else
-                                                                bolReturn = True
+                                                                bolReturn = Not bolFailed
                                                             End If
 
                                                             If bolReturn = False Then
@@ -1089,19 +1092,30 @@ Public Class clsDumpMail
                                        " WHERE [" & objConnector.Settings.KOMM_SID & "] = " & SID
                 Dim objConn As clsSQL_Connection = objConnector.objDb.Get_Connection
                 Dim cmd As SqlClient.SqlCommand = New SqlClient.SqlCommand(strSQL, objConn.Connection)
-                Dim fs As IO.FileStream = New IO.FileStream(SourceFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
-                ' The upper bound is Length - 1, so an empty file gives a zero-length array.
-                Dim MyData(CInt(fs.Length - 1)) As Byte
-                fs.Read(MyData, 0, MyData.Length)
-                fs.Close()
+                Try
+                    Dim fs As IO.FileStream = New IO.FileStream(SourceFilePath, System.IO.FileMode.Open, System.IO.FileAccess.Read)
+                    ' The upper bound is Length - 1, so an empty file gives a zero-length array.
+                    Dim MyData() As Byte = Nothing
+                    Try
+                        ReDim MyData(CInt(fs.Length - 1))
+                        fs.Read(MyData, 0, MyData.Length)
+                    Finally
+                        fs.Close()
+                    End Try
 
-                Dim param As SqlClient.SqlParameter = New SqlClient.SqlParameter("@Data", SqlDbType.VarBinary, MyData.Length, ParameterDirection.Input, False, 0, 0, Nothing, DataRowVersion.Current, MyData)
-                cmd.Parameters.Add(param)
-                If objConn.Connect Then
-                    cmd.ExecuteNonQuery()
-                    bolReturn = True
-                    objConn.DisConnect()
-                End If
+                    Dim param As SqlClient.SqlParameter = New SqlClient.SqlParameter("@Data", SqlDbType.VarBinary, MyData.Length, ParameterDirection.Input, False, 0, 0, Nothing, DataRowVersion.Current, MyData)
+                    cmd.Parameters.Add(param)
+                    If objConn.Connect Then
+                        Try
+                            cmd.ExecuteNonQuery()
+                            bolReturn = True
+                        Finally
+                            objConn.DisConnect()
+                        End Try
+                    End If
+                Finally
+                    cmd.Dispose()
+                End Try
             End If
         Catch ex As Exception
             objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString())
@@ -1903,6 +1917,8 @@ Public Class clsDumpMail
                                                 UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_MSGLEVEL_ERROR, System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString())
                             End If
                         End If
+                    Else
+                        Call Queue_ExistingSIDs()
                     End If
                 ElseIf bolDelete OrElse bolEditLinks Then
                     objLogger.Write("Status 'übersp.', Grund 5", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_MSGLEVEL_INFO, System.Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod.Name, Threading.Thread.CurrentThread.ManagedThreadId.ToString())
@@ -1916,6 +1932,26 @@ Public Class clsDumpMail
         End If
 
         DisposeObject(objProperty)
+    End Sub
+
+    ''' <summary>
+    ''' Queues every existing cRMSID property under its own name so OL_SaveMail keeps it, and moves
+    ''' SaveIndex past the highest suffix found.
+    ''' </summary>
+    Private Sub Queue_ExistingSIDs()
+        Dim objUserProperty As UserProperty = Nothing
+        For i As Integer = 1 To objMail.UserProperties.Count
+            Try
+                objUserProperty = objMail.UserProperties.Item(i)
+                If objUserProperty.Name.StartsWith("cRMSID") Then
+                    Dim intCurrentDump As Integer = CInt(Val(objUserProperty.Name.Substring(6)))
+                    If intCurrentDump = 0 Then intCurrentDump = 1
+                    colMailChanges.Add(New clsMailChange(clsMailChange.MAILCHANGEACTION.Property_Update, objUserProperty.Name, objUserProperty.Value.ToString()))
+                    If intCurrentDump >= SaveIndex Then SaveIndex = intCurrentDump + 1
+                End If
+                DisposeObject(objUserProperty)
+            Catch : End Try
+        Next
     End Sub
 
     ''' <summary>
@@ -2234,16 +2270,16 @@ Public Class clsDumpMail
                             .Rec_MainSIDs(intLinkName).Length > 0 AndAlso
                             .WithSubTable Then
                             'Sub-Id
-                            strSQL = "SELECT [" & .DbFldSub_SID & "]" & vbNewLine &
-                                     "  FROM [" & .DbTblSub & "]"
+                            strSQL = "SELECT m.[" & .DbFldSub_SID & "]" & vbNewLine &
+                                     "  FROM [" & .DbTblSub & "] m"
 
                             Select Case objConnector.Settings.Db_RightsFunction
                                 Case 2  'cRM-DB routine
                                     strSQL &= vbNewLine &
-                                              "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .DbTblMain & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ",'OLC')) r ON r.[SID] = m.[" & .DbFldMain_SID & "]"
+                                              "    INNER JOIN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .DbTblMain & "', " & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ",'OLC')) r ON r.[SID] = m.[" & .DbFldSub_MainSID & "]"
                                 Case 3  'live system routine
                                     strSQL &= vbNewLine &
-                                              strFilterString & "(m.[" & .DbFldMain_SID & "] NOT IN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .DbTblMain & "'," & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ",'OLC')))"
+                                              strFilterString & "(m.[" & .DbFldSub_MainSID & "] NOT IN (SELECT [SID] FROM [dbo].[cmbt_WELROTRA_tf_Berechtigungen] ('" & .DbTblMain & "'," & objConnector.objDb.GetSQLString(objConnector.Current_cRMUser_Name, 0) & ",'OLC')))"
                                     strFilter = "   AND "
                             End Select
 
@@ -2266,6 +2302,7 @@ Public Class clsDumpMail
                                         .Rec_SubSIDs(intLinkName) = IsNullOrNothing(objDbReader.ResultSet.Item(0).ToString, "").ToString
                                     Catch : End Try
                                 End If
+                                objDbReader.Close()
                             Catch ex As SqlClient.SqlException
                                 objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString())
                             Catch ex As Exception
@@ -2391,6 +2428,12 @@ Public Class clsDumpMail
 
         Dim objLink As clsLinkConfig
         Do
+            strMailSID = String.Empty
+            strQueryFields = String.Empty
+            j = 0
+            intLitCount = 0
+            bolAdditionalLinksOnly = False
+            objProperty = Nothing
             Try
                 objProperty = objMail.UserProperties.Find("cRMSID" & strMailID)
             Catch
@@ -2549,7 +2592,7 @@ Public Class clsDumpMail
                             strSelectQuery = "UPDATE [" & objConnector.Settings.Table_KOMMUNIKATION & "]" & vbNewLine &
                                              "   SET " & strFields & vbNewLine &
                                              " WHERE ([" & objConnector.Settings.KOMM_SID & "] = " & objConnector.objDb.GetSQLValue(strMailSID, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_SID, False, "", False) & ")"
-                            bolSuccess = objConnector.objDb.Execute_Command(strSelectQuery, Nothing, 0)
+                            bolSuccess = strFields.Length = 0 OrElse objConnector.objDb.Execute_Command(strSelectQuery, Nothing, 0)
                         Catch ex As Exception
                             objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString())
                         End Try
