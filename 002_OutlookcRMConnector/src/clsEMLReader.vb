@@ -52,7 +52,7 @@ Public Class clsEMLReader
                 ' one read wins.
                 If String.Compare(objAlternate.ContentType.MediaType, "text/plain", True) <> 0 Then
                     If String.Compare(objAlternate.ContentType.MediaType, "text/html", True) = 0 Then
-                        strBody = StreamToString(objAlternate.ContentStream)
+                        strBody = ViewToString(objAlternate)
                     End If
                 End If
             Next
@@ -66,6 +66,24 @@ Public Class clsEMLReader
             Return strBody.Trim
         End If
 
+    End Function
+
+    Private Shared Function ViewToString(ByVal view As System.Net.Mail.AlternateView) As String
+        Dim enc As System.Text.Encoding = System.Text.Encoding.UTF8
+        If Not String.IsNullOrEmpty(view.ContentType.CharSet) Then
+            Try
+                enc = System.Text.Encoding.GetEncoding(view.ContentType.CharSet)
+            Catch ex As ArgumentException
+            End Try
+        End If
+        Dim sMessage As String = String.Empty
+        Using theReader As IO.StreamReader = New IO.StreamReader(view.ContentStream, enc)
+            sMessage = theReader.ReadToEnd()
+            view.ContentStream.Seek(0, IO.SeekOrigin.Begin)
+            view.ContentStream.Close()
+        End Using
+
+        Return sMessage
     End Function
 
     Private Shared Function StreamToString(ByVal stream As IO.Stream) As String
