@@ -16,7 +16,7 @@ Public Class clsMAPI
         Private Const PR_SMTP_ADDRESS_W As Integer = &H39FE001F
         Private Const PidTagDisplayName As Integer = &H3001
         Private Const PR_DISPLAY_NAME As Integer = &H3001001F
-        Private Const PR_DISPLAY_NAME_A As Integer = &H3003001E
+        Private Const PR_DISPLAY_NAME_A As Integer = &H3001001E
         Private Const PR_DISPLAY_NAME_W As Integer = &H3001001F
 #End Region '#Create standard headers to GAL
 
@@ -105,7 +105,7 @@ Public Class clsMAPI
                     Dim objSender As Outlook.AddressEntry
                     objSender = MailItem.Sender
 
-                    ' If Sender is Nothing, no fallback runs and the result stays String.Empty.
+                    ' If Sender is Nothing, SenderEmailAddress is used as it stands.
                     If Not objSender Is Nothing Then
                         GetSenderAdress = GetSMTPAdressFromAdressEntry(objSender)
                         ' Falls back to SenderEmailAddress when the entry gave no address, so the
@@ -114,6 +114,8 @@ Public Class clsMAPI
                             GetSenderAdress = MailItem.SenderEmailAddress
                         End If
                         DisposeObject(objSender)
+                    Else
+                        GetSenderAdress = MailItem.SenderEmailAddress
                     End If
 
                 Else
@@ -312,8 +314,8 @@ Public Class clsMAPI
                             End If
 
                             If Address.ToUpper = strAdress.ToUpper Then
-                                ' GetAddressName_2010 tries the SMTP properties first, so the
-                                ' returned "name" can be the SMTP address itself.
+                                ' GetAddressName_2010 tries the display name properties first; the
+                                ' SMTP address is returned only when no display name is found.
                                 GetNameFromList = GetAddressName_2010(objAddressEntry.PropertyAccessor)
                             End If
                         End If
@@ -350,7 +352,7 @@ Public Class clsMAPI
                 Try
                     ' ToString is called on the returned value; a missing property throws here and
                     ' is swallowed.
-                    GetSMTPAddress_2010 = PropertyAccessor.GetProperty(iProperty).ToString
+                    GetSMTPAddress_2010 = PropertyAccessor.GetProperty(GetPropTagSchema(iProperty)).ToString
                 Catch
                 End Try
                 If GetSMTPAddress_2010.Trim.Length > 0 Then
@@ -362,33 +364,41 @@ Public Class clsMAPI
         Private Function GetAddressName_2010(ByVal PropertyAccessor As Object) As String
             GetAddressName_2010 = String.Empty
             Dim iProperty As Integer = 0
-            ' The two SMTP address properties are tried before any display name property. So an
-            ' entry that has an SMTP property returns that address here, not a display name.
+            ' The display name properties are tried before the two SMTP address properties. So an
+            ' SMTP address is returned here only when no display name is found.
             For i = 1 To 5
                 Select Case i
-                    Case 1 'GetProperty(PR_SMTP_ADDRESS) MAPIString值 
-                        iProperty = PR_SMTP_ADDRESS
-
-                    Case 2 'GetProperty(PR_SMTP_ADDRESS_W) MAPIString值
-                        iProperty = PR_SMTP_ADDRESS_W
-
-                    Case 3 'GetProperty(PidTagDisplayName)
+                    Case 1 'GetProperty(PidTagDisplayName)
                         iProperty = PidTagDisplayName
 
-                    Case 4 'GetProperty(PR_DISPLAY_NAME_A) MAPIString值
+                    Case 2 'GetProperty(PR_DISPLAY_NAME_A) MAPIString值
                         iProperty = PR_DISPLAY_NAME_A
 
-                    Case 5 'GetProperty(PR_DISPLAY_NAME_W) MAPIString值
+                    Case 3 'GetProperty(PR_DISPLAY_NAME_W) MAPIString值
                         iProperty = PR_DISPLAY_NAME_W
+
+                    Case 4 'GetProperty(PR_SMTP_ADDRESS) MAPIString值 
+                        iProperty = PR_SMTP_ADDRESS
+
+                    Case 5 'GetProperty(PR_SMTP_ADDRESS_W) MAPIString值
+                        iProperty = PR_SMTP_ADDRESS_W
                 End Select
                 Try
-                    GetAddressName_2010 = PropertyAccessor.GetProperty(iProperty).ToString
+                    GetAddressName_2010 = PropertyAccessor.GetProperty(GetPropTagSchema(iProperty)).ToString
                 Catch
                 End Try
                 If GetAddressName_2010.Trim.Length > 0 Then
                     Exit For
                 End If
             Next
+        End Function
+
+        Private Function GetPropTagSchema(ByVal iProperty As Integer) As String
+            ' A bare property id gets the Unicode string type appended.
+            If iProperty <= &HFFFF Then
+                iProperty = (iProperty << 16) Or &H1F
+            End If
+            Return "http://schemas.microsoft.com/mapi/proptag/0x" & iProperty.ToString("X8")
         End Function
 #End Region  '#Find GAL EmailAdress and Name
 
