@@ -389,9 +389,9 @@ Public Class clsMailItem
 
         If RawText.Trim.Length > 0 Then
 
-            ' Drops one space, no-break space or tab before a line-break character and writes CRLF
-            ' in its place.
-            MatchPattern = "[ " & Chr(160) & Chr(194) & vbTab & "]?[\n|\r|\r\n]"
+            ' Drops one space, no-break space or tab before a line break (CRLF, LF or CR) and writes
+            ' CRLF in its place.
+            MatchPattern = "[ " & Chr(160) & Chr(194) & vbTab & "]?(\r\n|\n|\r)"
             ReplacePattern = vbCrLf
             strResult = Regex.Replace(RawText, MatchPattern, ReplacePattern)
 
