@@ -41,13 +41,13 @@ Partial Public Class clsPropPage_Appts
 
         ' Without the ribbon tab, the page shows only the not-supported notice and stays disabled.
         If objOLAddinModule.AdxRibbonTab1.Visible Then
-            AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
 
             Call ConfigurePage()
 
             ' ConfigurePage disables the page when it cannot create folder settings.
             ' DisplaySettings, reached through Language_Changed, needs those settings.
             If Me.Enabled Then
+                AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
 
                 Call Language_Changed()
 
@@ -163,6 +163,7 @@ Partial Public Class clsPropPage_Appts
 
     Private Sub clsPropPage_Appts_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
 
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
         objFolderSettings = Nothing
 
     End Sub
@@ -494,7 +495,7 @@ Partial Public Class clsPropPage_Appts
             .Item("FolderType") = strCurrentFolder_Type
 
             'reset default folder setting: if set
-            If .Item("IsDefaultSyncFolder") <> "0" Then
+            If Val(.Item("IsDefaultSyncFolder")) <> 0 Then
                 objConnector.Settings.Reset_DefaultFolder(strCurrentFolder_Type)
             End If
 
