@@ -956,9 +956,9 @@ Partial Public Class clsPropPage_Contacts
             .Item("FolderName") = strCurrentFolder_Name
             .Item("FolderType") = strCurrentFolder_Type
 
-            ' Only the exact text "0" counts as not default here, unlike the Val tests elsewhere.
+            ' A zero or empty value counts as not default here, as in the Val tests elsewhere.
             ' Reset_DefaultFolder for this type runs before this folder's settings are saved.
-            If .Item("IsDefaultSyncFolder") <> "0" Then
+            If Val(.Item("IsDefaultSyncFolder")) <> 0 Then
                 objConnector.Settings.Reset_DefaultFolder(strCurrentFolder_Type)
             End If
 
