@@ -47,12 +47,12 @@ Public Class clsPropPage_Mails
             lblNotSupported.Visible = True
             Me.Enabled = False
         Else
-            AddHandler LanguageChanged, AddressOf Language_Changed
             ConfigurePage()
             ' ConfigurePage leaves the page enabled only after DisplaySettings has run, that is,
             ' only once objFolderSettings exists. Language_Changed ends in DisplaySettings, which
             ' reads objFolderSettings.
             If Me.Enabled = True Then
+                AddHandler LanguageChanged, AddressOf Language_Changed
                 Language_Changed()
                 With UltraToolTipManager1
                     .InitialDelay = objConnector.Settings.TooltippDelay
