@@ -31,11 +31,11 @@ Public Class clsPropPage_Tasks
         ' shows only the warning label and stays disabled, and no language handler is registered.
         If objOLAddinModule.AdxRibbonTab1.Visible = True Then 'falls eine Version nicht mehr unterstützt wird, ist der Task-Ribbon nicht mehr aktiv
 
-            AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
             ConfigurePage()
             ' ConfigurePage disables the page when there is no folder path or no connector.
             ' objFolderSettings may then be Nothing, so nothing that reads it may run.
             If Me.Enabled Then
+                AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
                 Language_Changed()
                 With UltraToolTipManager1
                     ' Tooltip timings come from the connector settings and are applied only on an
@@ -138,6 +138,7 @@ Public Class clsPropPage_Tasks
     End Sub
 
     Private Sub clsPropPage_Tasks_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyClass.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
         objFolderSettings = Nothing
     End Sub
 
@@ -203,7 +204,7 @@ Public Class clsPropPage_Tasks
                 With cmbOLMode
                     If .SelectedIndex >= 0 Then
                         Select Case .SelectedItem.ToString
-                            Case GetCultureString("000334") 'alle Elemente
+                            Case GetCultureString("000340") 'alle Elemente
                                 strNewSyncMode = Val(EntryRecognition.All).ToString
                             Case Else 'nur Elemente mit passender Kategorie
                                 strNewSyncMode = Val(EntryRecognition.ByCategory).ToString
@@ -440,7 +441,7 @@ Public Class clsPropPage_Tasks
 
             ' Any value other than exactly "0", including an empty string, triggers the reset for
             ' this folder type before saving.
-            If .Item("IsDefaultSyncFolder") <> "0" Then 'nur den letzten Eintrag auf den Folder als Journal/Aufgabe/Kalender/Kontakt-Default-Folder setzen
+            If Val(.Item("IsDefaultSyncFolder")) <> 0 Then 'nur den letzten Eintrag auf den Folder als Journal/Aufgabe/Kalender/Kontakt-Default-Folder setzen
                 objConnector.Settings.Reset_DefaultFolder(strCurrentFolder_Type)
             End If
 
