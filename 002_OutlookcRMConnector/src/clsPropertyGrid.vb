@@ -170,6 +170,7 @@ Public Class clsPropertyGrid
         ' loading fails.
         bolLoading = True
         Try
+            Me.dtSettings = New DataTable
             With Me.dtSettings
                 .Columns.Add("ID", GetType(String))
                 .Columns.Add("Section", GetType(String))
