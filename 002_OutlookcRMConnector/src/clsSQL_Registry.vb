@@ -471,7 +471,7 @@ Public Class clsSQL_Registry
                 ' There is no ORDER BY, so the row read first can be any of the matching users,
                 ' including 'MasterTemplate'. An empty string is returned when no row matches or
                 ' on error.
-                If .Get_QueryResult("SELECT DISTINCT [User] FROM [dbo].[uni_DbRegistry] WHERE ([Application] = '" & SqlText(AppName) & "') AND ([Section] = '" & SqlText(SectionName) & "') AND ([Entry] = '" & SqlText(KeyName) & "')", CommandBehavior.SingleResult) Then
+                If .Get_QueryResult("SELECT DISTINCT [User] FROM [dbo].[uni_DbRegistry] WHERE ([Application] = '" & SqlText(AppName) & "') AND ([Section] = '" & SqlText(SectionName) & "') AND ([Entry] LIKE '" & SqlText(KeyName) & "')", CommandBehavior.SingleResult) Then
 
                     If .ResultSet IsNot Nothing AndAlso
                        .ResultSet.HasRows Then
