@@ -151,9 +151,9 @@ Public Class clsSQL_Table
     Public ReadOnly Property IsReadOnly() As Boolean
         Get
             With objDataAdapter
-                If .InsertCommand Is Nothing OrElse .InsertCommand.CommandText.Length = 0 And _
-                    .UpdateCommand Is Nothing OrElse .UpdateCommand.CommandText.Length = 0 And _
-                    .DeleteCommand Is Nothing OrElse .DeleteCommand.CommandText.Length = 0 Then
+                If (.InsertCommand Is Nothing OrElse .InsertCommand.CommandText.Length = 0) And _
+                    (.UpdateCommand Is Nothing OrElse .UpdateCommand.CommandText.Length = 0) And _
+                    (.DeleteCommand Is Nothing OrElse .DeleteCommand.CommandText.Length = 0) Then
 
                     Return True
                 End If
@@ -178,6 +178,10 @@ Public Class clsSQL_Table
             ' work in the generated SQL.
             objBuilder.QuotePrefix = "["
             objBuilder.QuoteSuffix = "]"
+
+            objDataAdapter.InsertCommand = objBuilder.GetInsertCommand()
+            objDataAdapter.UpdateCommand = objBuilder.GetUpdateCommand()
+            objDataAdapter.DeleteCommand = objBuilder.GetDeleteCommand()
 
             bolRet = Not IsReadOnly
 
