@@ -198,7 +198,7 @@ Partial Public Class clsSettings
                                         End If
                                         DelWinRegistryKey(strSec, strTmpl, "LinkWithSubTable_" & k.ToString)
                                         SetWinRegistryValue(strTmpl, "LinkModel_" & k.ToString,
-                                                            CStr(IIf(blnHasSub, "0", "1")), strSec)
+                                                            CStr(IIf(blnHasSub, "1", "0")), strSec)
                                     End If
                                 Next
                             Next
@@ -423,8 +423,6 @@ Partial Public Class clsSettings
 
                             MeetingSupport = 1
                         End If
-                    Else
-                        MeetingSupport = 0
                     End If
 
                     If existingSettingsVersion < 8 Then 'v7 to v8, enhancing optional settings
@@ -450,7 +448,7 @@ Partial Public Class clsSettings
                         DelWinRegistryKey("Template", "Database", "MultipleMailAddresses")
                         DelWinRegistryKey("User", "Database", "MultipleMailAddresses")
 
-                        Dim typ As String = GetRegistryValue("Database", "cRM_Modeltype_TypDir", "relational", False)
+                        Dim typ As String = GetRegistryValue("General", "cRM_Modeltype_TypDir", "relational", False)
                         ' The match is exact and case-sensitive. Only "Comboboxen" gives "1". The
                         ' "relational" default and any other text give "0".
                         If typ = "Comboboxen" Then
