@@ -589,7 +589,9 @@ Partial Public Class clsSettings
             CreateUserFoldersFromTemplate(True)
         End If
 
-        ValueBuffer.Clear()
+        If Not ValueBuffer Is Nothing Then
+            ValueBuffer.Clear()
+        End If
 
         Return blnResult
     End Function
