@@ -409,7 +409,7 @@ Partial Public Class clsSettings : Implements IDisposable
                         Try
                             objFolder = modConnector.GetFolderObject(olFolder)
                             If Not objFolder Is Nothing Then
-                                If objFolder.Parent.EntryID = olDeletedItemsID Then objFolder = Nothing
+                                If objFolder.Parent.EntryID = olDeletedItemsID Then DisposeObject(objFolder) : objFolder = Nothing
                             Else
                                 objLogger.Write("Folder with ID " & olFolder & " not found!", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_WARNING_L1, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString)
                             End If
@@ -423,6 +423,7 @@ Partial Public Class clsSettings : Implements IDisposable
                             OLFolder_Remove(olFolder)
                         End If
                     End If
+                    If Not objFolder Is Nothing Then DisposeObject(objFolder)
                     objFolder = Nothing
                 Next
                 DisposeObject(objFolder)
