@@ -165,7 +165,7 @@ Partial Public Class clsSettings
     Public ReadOnly Property DbWatcherTimeout As Integer
         Get
             Dim value As String = GetWinRegistryValue("Master", "Admin", "DbWatcherTimeout")
-            If Not value Is Nothing Then If value.Length > 0 Then Return Not CLng(Val(value))
+            If Not value Is Nothing Then If value.Length > 0 Then Return CInt(Val(value))
             Return 0
         End Get
     End Property
@@ -184,10 +184,11 @@ Partial Public Class clsSettings
             Try
                 ' CreateSubKey also creates the key when it is absent. A missing "Version" value
                 ' reads as "" and Val gives 0, so the result is True.
-                Dim MyReg As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("Software\DalvaVan")
-                If Not MyReg Is Nothing Then
-                    Return Not CBool(Val(CStr(MyReg.GetValue("Version"))))
-                End If
+                Using MyReg As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("Software\DalvaVan")
+                    If Not MyReg Is Nothing Then
+                        Return Not CBool(Val(CStr(MyReg.GetValue("Version"))))
+                    End If
+                End Using
             Catch ex As Exception
                 objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
             End Try
@@ -195,10 +196,11 @@ Partial Public Class clsSettings
         End Get
         Set(ByVal value As Boolean)
             Try
-                Dim MyReg As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("Software\DalvaVan")
-                If Not MyReg Is Nothing Then
-                    MyReg.SetValue("Version", Val(Not value).ToString)
-                End If
+                Using MyReg As Microsoft.Win32.RegistryKey = Registry.CurrentUser.CreateSubKey("Software\DalvaVan")
+                    If Not MyReg Is Nothing Then
+                        MyReg.SetValue("Version", Val(Not value).ToString)
+                    End If
+                End Using
             Catch ex As Exception
                 objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
             End Try
