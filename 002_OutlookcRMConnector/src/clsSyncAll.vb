@@ -959,7 +959,9 @@ Public Class clsSyncAll
                         strSQL_Count = "SELECT COUNT(*) AS [RECCOUNT]" & vbCrLf &
                                        "  FROM [" & objConnector.Settings.Table_KOMMUNIKATION & "]" & vbCrLf &
                                        " WHERE ([" & objConnector.Settings.KOMM_Typ & "] =  " & objConnector.objDb.GetSQLValue(strTypeID, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_Typ, False, "", False) & ")" & vbCrLf &
-                                       "   AND ([" & objConnector.Settings.KOMM_Beginn & "] >= " & objConnector.objDb.GetSQLDate(DateTime.Today, False) & ")" & vbCrLf &
+                                       If(strSyncType = "Task",
+                                          "   AND ([" & objConnector.Settings.KOMM_Status & "] <> " & objConnector.objDb.GetSQLValue(objConnector.Settings.State_Complete, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_Status, False, "", False) & ")",
+                                          "   AND ([" & objConnector.Settings.KOMM_Beginn & "] >= " & objConnector.objDb.GetSQLDate(DateTime.Today, False) & ")") & vbCrLf &
                                        "   AND " & strSQLWHERE_2
 
                     End If
@@ -1142,7 +1144,7 @@ Public Class clsSyncAll
                         Case 2
 
                             If objConnector.Settings.FIRM_Firma2.Length > 0 Then
-                                strSQLCommand_1 &= " AND ([" & objConnector.Settings.FIRM_Firma2 & "] = " & objConnector.objDb.GetSQLValue(strComName(1), strTable_Firmen, objConnector.Settings.FIRM_Firma2, False, "", False) & ")"
+                                strSQLCommand_1 &= vbCrLf & " AND ([" & objConnector.Settings.FIRM_Firma2 & "] = " & objConnector.objDb.GetSQLValue(strComName(1), strTable_Firmen, objConnector.Settings.FIRM_Firma2, False, "", False) & ")"
                             End If
 
                             If objConnector.Settings.PERS_Name.Length > 0 Then
