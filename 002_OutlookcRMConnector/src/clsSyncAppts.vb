@@ -937,7 +937,7 @@ Public Class clsSyncAppts
                      If objConnector.Settings.KOMM_Beginn.ToString.Length > 0 Then strUpdates &= ", [" & objConnector.Settings.KOMM_Beginn.ToString & "] = " & OLDate2SQL(datStart, bolTimeCheck, False)
                      ' bolTimeCheck is False when both time columns are configured or the Outlook
                      ' item is all-day. All-day items write NULL times.
-                     If Not bolTimeCheck Then
+                     If Not bolTimeCheck AndAlso objConnector.Settings.KOMM_BeginnStd.ToString.Length > 0 Then
                         ' time has to be synced
                         If Not bolAllDayEvent Then
                            strUpdates &= ", [" & objConnector.Settings.KOMM_BeginnStd.ToString & "] = " & objConnector.objDb.GetSQLValue(datStart, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_BeginnStd, False, "HH:mm", True)
@@ -965,7 +965,7 @@ Public Class clsSyncAppts
                      .End = datEnd
                      .AllDayEvent = bolAllDayEvent
 
-                     If bolAllDayEvent Then .Duration = CInt((DateDiff(DateInterval.Day, datStart, datEnd) + 1) * 1440)
+                     If bolAllDayEvent Then .Duration = CInt(DateDiff(DateInterval.Day, datStart, datEnd) * 1440)
 
                      bolSaveNeeded = True
                   End If
@@ -1108,7 +1108,7 @@ Public Class clsSyncAppts
                            ' set customer info as body
                            strBody = strContact
                         End If
-                        strUpdates &= ", [" & objConnector.Settings.KOMM_Bemerkung.ToString & "] = " & objConnector.objDb.GetSQLValue(strBodyNew, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_Bemerkung, False, "", False)
+                        strUpdates &= ", [" & objConnector.Settings.KOMM_Bemerkung.ToString & "] = " & objConnector.objDb.GetSQLValue(strBody, objConnector.Settings.Table_KOMMUNIKATION, objConnector.Settings.KOMM_Bemerkung, False, "", False)
                         bolCRMRecordChanged = True
                         bolBodyCheckPerformed = True
                      End If
