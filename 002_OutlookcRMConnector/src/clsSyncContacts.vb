@@ -182,7 +182,7 @@ Public Class clsSyncContacts
                          "           ," & strUserName & ")"
               End If
 
-              bolSuccess = objConnector.objDb.Execute_Command(strSQL)
+              bolSuccess = objConnector.objDb.Execute_Command(strSQL) AndAlso bolSuccess
             End With
           End If
         End If
@@ -442,7 +442,7 @@ Public Class clsSyncContacts
           If distObj.DirectMatches > 0 AndAlso Me.OL_GetItem("", distObj.FolderID, SID, True, True) Then
             If Me.Check_Folder(distObj.FolderID) Then
               If Me.cRM_GetItem(TableName, SID) Then
-                bolSuccess = Me.DoSync(EventSource:="Database")
+                If Not Me.DoSync(EventSource:="Database") Then bolIsFail = True
               End If
             End If
 
