@@ -91,6 +91,7 @@ Public Class clscRMXMLReader
             Dim objItem As Object
             Dim loopItem As Integer
             Dim Result As String = String.Empty
+            Dim bStep As Boolean = False
             Dim nav As DOMNode = DOM
             Dim XMLPathItems() As String
 
@@ -100,8 +101,10 @@ Public Class clscRMXMLReader
                 Try
                     If nav.Name.ToLower = XMLPathItems(XMLPathItems.GetLowerBound(0)) Then
                         For loopItem = XMLPathItems.GetLowerBound(0) + 1 To XMLPathItems.GetUpperBound(0)
+                            bStep = False
                             For Each objItem In nav.Childs
                                 If objItem.Name.ToString.ToLower = XMLPathItems(loopItem) Then
+                                    bStep = True
                                     If loopItem = XMLPathItems.GetUpperBound(0) Then
                                         Result = CType(objItem.Value, String)
                                         Exit For
@@ -113,6 +116,7 @@ Public Class clscRMXMLReader
                             Next
 
                             If Result.Length > 0 Then Exit For
+                            If Not bStep Then Exit For
                         Next
                     End If
                 Catch ex As Exception
@@ -134,6 +138,7 @@ Public Class clscRMXMLReader
             Dim loopItem As Integer
             Dim nav As DOMNode = DOM
             Dim bFound As Boolean = False
+            Dim bStep As Boolean = False
             Dim XMLPathItems() As String
 
             If XMLPath.Trim.Length > 0 Then
@@ -142,8 +147,10 @@ Public Class clscRMXMLReader
                 Try
                     If nav.Name.ToLower = XMLPathItems(XMLPathItems.GetLowerBound(0)) Then
                         For loopItem = XMLPathItems.GetLowerBound(0) + 1 To XMLPathItems.GetUpperBound(0)
+                            bStep = False
                             For Each objItem In nav.Childs
                                 If objItem.Name.ToString.ToLower = XMLPathItems(loopItem) Then
+                                    bStep = True
                                     ' If the matched entry is a NodeItem this cast throws. The
                                     ' catch logs it and Nothing is returned.
                                     nav = CType(objItem, DOMNode)
@@ -157,6 +164,7 @@ Public Class clscRMXMLReader
                             Next
 
                             If bFound Then Exit For
+                            If Not bStep Then Exit For
                         Next
                     End If
                 Catch ex As Exception
@@ -174,18 +182,16 @@ Public Class clscRMXMLReader
         DOM = New DOMNode
         DOM.Name = "Root"
         PosDataMark = Data.IndexOf("<!-- DATA -->" & vbCrLf)
-        ' A marker at position 0 does not split the text. Example: a marker at 40 gives DTD
+        ' A marker at position 0 also splits the text. Example: a marker at 40 gives DTD
         ' the first 53 characters, and data starts at 55, after the 13-character marker and
         ' the CRLF.
-        If PosDataMark > 0 Then
+        If PosDataMark >= 0 Then
             DTD = Data.Substring(0, PosDataMark + 13)
             Data = Data.Substring(PosDataMark + 13 + 2)
         End If
 
-        ' &lt; and &gt; stay encoded here and are decoded per name and value, so the tag
-        ' pattern can't take them for tag brackets.
-        Data = Data.Replace("&quot;", """")
-        Data = Data.Replace("&amp;", "&")
+        ' &lt;, &gt;, &quot; and &amp; stay encoded here and are decoded per name and value,
+        ' &amp; last, so the tag pattern can't take them for tag brackets or quotes.
         Data = Data.Replace("&apos;", "'")
         Data = Data.Replace("&nbsp;", " ")
         Data = Data.Replace("&laquo;", "«")
@@ -220,6 +226,7 @@ Public Class clscRMXMLReader
             ' value.
             If m.Success AndAlso m.Index >= ReadPosition Then
                 TagName = m.Value
+                If Not m.Value.StartsWith("</") Then NameAttrib = String.Empty
                 GetTagElements(TagName, NameAttrib)
                 If Not m.Value.StartsWith("</") Then
                     ' An opening item tag makes no node. Its end marks where the value text
@@ -234,7 +241,7 @@ Public Class clscRMXMLReader
                         .Parent = CurrentNode
                         .Depth = CurrentNode.Depth + 1
                         ' The name attribute wins over the tag name.
-                        If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">") Else If TagName.Length > 0 Then .Name = TagName.Replace("&lt;", "<").Replace("&gt;", ">")
+                        If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&") Else If TagName.Length > 0 Then .Name = TagName.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
                     End With
                     CurrentNode.Childs.Add(NewNode)
                     ReadPosition = m.Index + m.Length
@@ -249,8 +256,8 @@ Public Class clscRMXMLReader
                             ' The name comes from the opening tag's name attribute, still held
                             ' in NameAttrib because GetTagElements finds nothing in a closing
                             ' tag.
-                            .Value = Data.Substring(ReadPosition, m.Index - ReadPosition).Replace("&lt;", "<").Replace("&gt;", ">")
-                            If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">")
+                            .Value = Data.Substring(ReadPosition, m.Index - ReadPosition).Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
+                            If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
                         End With
                         CurrentNode.Childs.Add(NewItem)
                         ReadPosition = m.Index + m.Length
