@@ -52,6 +52,25 @@ Public Class clscRM_MailTemplate
         ' The count is reset so that the first attachment of this load re-creates the array
         ' instead of appending to one from an earlier load.
         Me.AttachmentCount = 0
+        Me.Attachments = Nothing
+        Me.Version = String.Empty
+        Me.Description = String.Empty
+        Me.Sender = String.Empty
+        Me.Receiver = String.Empty
+        Me.ReceiverField1 = String.Empty
+        Me.ReceiverField2 = String.Empty
+        Me.ReceiverField3 = String.Empty
+        Me.Receiver_CC = String.Empty
+        Me.Subject = String.Empty
+        Me.Body = String.Empty
+        Me.EncryptPW = String.Empty
+        Me.Encrypt = False
+        Me.ConvertUmlauts = False
+        Me.ReceiverMode = cRMMailTemplate_ReceiverMode.SingleReceiver
+        Me.BodyFormat = cRMMailTemplate_BodyFormat.Text
+        Me.bolOptionError = False
+        Me.bolAttachmentError = False
+        Me.bolOtherError = False
         Try
             ' Trimming removes leading whitespace, so the first entry begins directly with its
             ' tag.
@@ -80,10 +99,10 @@ Public Class clscRM_MailTemplate
                                     ' either case gives True, and anything else gives False.
                                     Me.Encrypt = (arrOptions(j).Substring(6, 1).Trim.ToUpper = "T")
                                 ElseIf arrOptions(j).ToUpper.StartsWith("OPTPW:") Then
-                                    Me.EncryptPW = arrOptions(j).Substring(6)
-                                    k = Me.EncryptPW.IndexOf(";")
+                                    Me.EncryptPW = strTemp.Substring(strTemp.IndexOf("OPTPW:", StringComparison.OrdinalIgnoreCase) + 6)
+                                    k = Me.EncryptPW.IndexOf(";;OPT", StringComparison.OrdinalIgnoreCase)
                                     If k > -1 Then
-                                        Me.EncryptPW = Me.EncryptPW.Substring(0, k - 1)
+                                        Me.EncryptPW = Me.EncryptPW.Substring(0, k)
                                     End If
                                 ElseIf arrOptions(j).ToUpper.StartsWith("OPTUM:") Then
                                     ' This follows the same rule as OPTCO: only a "T" or "t"
