@@ -62,6 +62,7 @@ Public Class clscRM_cRMFile
                 End If
 
                 objViews = .GetNode("root\profile\list\views")
+                If Not objViews Is Nothing Then
                 For Each objView In objViews.Childs
                     If objView.Name.ToLower = "view" Then
                         ' vbItem is typed Object, so Name and Value are resolved at run time.
@@ -86,6 +87,7 @@ Public Class clscRM_cRMFile
                         DisposeObject(vbItem)
                     End If
                 Next objView
+                End If
             End With
         End If
     End Sub
@@ -201,8 +203,8 @@ Public Class clscRM_ETPFile
                                     ReDim Preserve Me.Columns(Me.ColumnCount)
                                 End If
                                 Me.Columns(Me.ColumnCount) = objColumn
+                                Me.ColumnCount += 1
                             End If
-                            Me.ColumnCount += 1
                         End If
 
                     Next
