@@ -53,6 +53,7 @@ Partial Public Class frmOptions
 
         If objDb_Config Is Nothing OrElse objDb_Config.TestConnection = False Then
             objDb_Config = Nothing
+            objAuthType = clsDb_SQL.SQL_AUTHORIZATIONTYPE.Integrated
 
             Select Case Section
                 Case "Net"
@@ -272,7 +273,7 @@ Partial Public Class frmOptions
         Dim strUsernameMem As String = String.Empty
         Dim strDatabse As String
         Dim objSqlConnection As clsSQL_Connection
-        Dim objRecordSet As SqlDataReader
+        Dim objRecordSet As SqlDataReader = Nothing
         Dim cmbTargetControl As ComboBox = Nothing
         Dim strFieldValue As String
 
@@ -299,6 +300,7 @@ Partial Public Class frmOptions
 
         '-----------------------------------------------------------------
         objSqlConnection = objDb_Config.Get_Connection
+        Try
         If objSqlConnection.Connect() Then
             Dim sqlCommand As New SqlCommand
             objRecordSet = Nothing
@@ -358,8 +360,11 @@ Partial Public Class frmOptions
             End If
             objRecordSet = Nothing
         End If
-        objSqlConnection.DisConnect()
-        objSqlConnection = Nothing
+        Finally
+            If objRecordSet IsNot Nothing Then objRecordSet.Close()
+            objSqlConnection.DisConnect()
+            objSqlConnection = Nothing
+        End Try
         '-----------------------------------------------------------------
 
         With cmbTargetControl
