@@ -37,7 +37,7 @@ Partial Public Class frmOptions
                         vlTypes.ValueListItems.Clear()
                         vlCatFields.ValueListItems.Clear()
                         vlCatAssFields.ValueListItems.Clear()
-                        vlCatAssFields.ValueListItems.Clear()
+                        vlMailAddrFields.ValueListItems.Clear()
                         vlEmpFields.ValueListItems.Clear()
                         vlCountryFields.ValueListItems.Clear()
                         vlPersFields.ValueListItems.Clear()
@@ -268,12 +268,12 @@ Partial Public Class frmOptions
                         ' MAILADRESSEN
                         If GetTableName("MAILADRESSEN") = "MAILADRESSEN" Then
                             strTable = "MAILADRESSEN"
-                            Fill_FieldList(strTable, vlCatAssFields)
+                            Fill_FieldList(strTable, vlMailAddrFields)
                             .MailAddressModel = 1
                             .Table_MAILADDRESSES = strTable
-                            .MAILADDRESSES_SrcTable = GetFieldName(vlCatAssFields, "TABELLE")
-                            .MAILADDRESSES_SrcSID = GetFieldName(vlCatAssFields, "SID")
-                            .MAILADDRESSES_Mail = GetFieldName(vlCatAssFields, "EMAIL")
+                            .MAILADDRESSES_SrcTable = GetFieldName(vlMailAddrFields, "TABELLE")
+                            .MAILADDRESSES_SrcSID = GetFieldName(vlMailAddrFields, "SID")
+                            .MAILADDRESSES_Mail = GetFieldName(vlMailAddrFields, "EMAIL")
                             strTable = ""
                         End If
 
