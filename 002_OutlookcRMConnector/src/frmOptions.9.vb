@@ -472,7 +472,7 @@ Partial Public Class frmOptions
                     '20200918
                     .Add(New clsPropertyGrid.PropertyGridEntry("MaxSaveMailRepeats", strCultureKey, modLanguage.GetCultureString("001088"), objConnector.Settings.MaxSaveMailRepeats, "Integer", , 0, "", modLanguage.GetCultureString("001089")))
 
-                    .Add(New clsPropertyGrid.PropertyGridEntry("CRX_Extension", strCultureKey, modLanguage.GetCultureString("000925"), objConnector.Settings.CRX_Extension, "DropDown", vlFileType_REL, "crx", "", modLanguage.GetCultureString("000926"), bolDirection_isEnabled))
+                    .Add(New clsPropertyGrid.PropertyGridEntry("CRX_Extension", strCultureKey, modLanguage.GetCultureString("000925"), objConnector.Settings.CRX_Extension, "DropDown", vlFileType_REL, "crx", "", modLanguage.GetCultureString("000926")))
 
                     strCultureKey = modLanguage.GetCultureString("000653")
                     ' These view rows choose from vlcRMViews, which this method does not fill.
