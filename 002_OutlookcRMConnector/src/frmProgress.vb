@@ -20,6 +20,9 @@ Public Class frmProgress
     Private Sub Language_Changed()
         Me.Button1.Text = GetCultureString("000102")
     End Sub
+    Private Sub frmProgress_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
     Private Sub frmProgress_Paint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         '
         ' If the user changes the Theme we need to change back colors
