@@ -26,6 +26,13 @@ Friend Class frmSelectcRMProject
 
     End Sub
 
+    Private Sub frmSelectcRMProject_Disposed(sender As Object, e As EventArgs) Handles MyBase.Disposed
+
+        ' Language_Changed-Handler entfernen
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Me.Language_Changed
+
+    End Sub
+
     Private Sub frmSelectcRMProject_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
 
         ' Read again on every paint so a theme change shows without reopening the dialog.
