@@ -390,7 +390,7 @@ Public Class frmSelectcRMRecord
             Case Chr(Keys.Enter)
 
                 'select row via enter
-                If MultiSelect = True Then
+                If MultiSelect = True AndAlso grdRecords.ActiveRow IsNot Nothing Then
                     grdRecords.ActiveRow.Cells("Selected").Value = True
                 End If
                 Button1_Click(Nothing, New EventArgs)
@@ -402,7 +402,7 @@ Public Class frmSelectcRMRecord
 
     Private Sub grdRecords_DoubleClick(sender As Object, e As EventArgs) Handles grdRecords.DoubleClick
 
-        If MultiSelect = True Then grdRecords.ActiveRow.Cells("Selected").Value = True
+        If MultiSelect = True AndAlso grdRecords.ActiveRow IsNot Nothing Then grdRecords.ActiveRow.Cells("Selected").Value = True
 
         Button1_Click(Nothing, New EventArgs)
 
@@ -426,6 +426,7 @@ Public Class frmSelectcRMRecord
         bolLoading = True
         Try
 
+            If objTable IsNot Nothing Then objTable.Dispose() : objTable = Nothing
             objTable = New clsSQL_Table(objConnector.objDb, SelectCommand, "Records")
 
             With objTable
@@ -450,6 +451,8 @@ Public Class frmSelectcRMRecord
                     Else
                         strError = GetCultureString("000194") ' "Es wurden keine Datensätze gefunden, die Ihren Suchkriterien entsprechen."
                     End If
+                Else
+                    strError = GetCultureString("000196") ' "Unbekannter Fehler beim Laden der Datensätze. Bitte versuchen Sie es erneut!"
                 End If
 
             End With
@@ -762,6 +765,7 @@ Public Class frmSelectcRMRecord
                 End If
 
                 Try
+                    If objTable IsNot Nothing Then objTable.Dispose() : objTable = Nothing
                     objTable = New clsSQL_Table(objConnector.objDb, strSQL, "Records")
                     With objTable
                         'first check
@@ -818,7 +822,7 @@ Public Class frmSelectcRMRecord
                             ' are what the search-field list, the saved search field and the saved
                             ' sort order refer to.
                             .Header.Caption = StrConv(.Header.Caption, VbStrConv.ProperCase)
-                            cmbSearchFields.Items.Add(.Header.Caption)
+                            If Not cmbSearchFields.Items.Contains(.Header.Caption) Then cmbSearchFields.Items.Add(.Header.Caption)
 
                             'performance reasons
                             If grdRecords.DisplayLayout.Rows.FilteredInRowCount < 10000 Then
