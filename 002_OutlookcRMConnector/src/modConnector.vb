@@ -798,7 +798,7 @@ Module modConnector
         If indexHTML >= 0 Then
             strBody = strBody.Substring(0, indexHTML)
             While strBody.EndsWith(ControlChars.CrLf)
-                indexCR = strBody.LastIndexOf(ControlChars.CrLf) - 1
+                indexCR = strBody.LastIndexOf(ControlChars.CrLf)
                 strBody = strBody.Substring(0, indexCR).Trim
             End While
         End If
@@ -817,14 +817,16 @@ Module modConnector
             ' previous one's display name, so none points into the replaced text. The load-mark
             ' attachment is removed here.
             iNewPos = NewBody.Length + 1
-            For iii = 1 To .Attachments.Count
+            iii = 1
+            While iii <= .Attachments.Count
                 If .Attachments.Item(iii).DisplayName = strLoadMark Then
                     .Attachments.Item(iii).Delete()
                 Else
                     .Attachments.Item(iii).Position = iNewPos
                     iNewPos += .Attachments.Item(iii).DisplayName.Length
+                    iii += 1
                 End If
-            Next
+            End While
             .Body = NewBody
 
             ' Val reads the leading major version number from the version string. The load-mark
@@ -1735,8 +1737,8 @@ Module modConnector
                            .PERS_PRIV_Telefon.Length = 0, vbCrLf &
                          "     , '' AS [TELEFON]", "") & vbCrLf &
                          "     , IsNULL(p.[" & .PERS_Mail & "], IsNULL(f.[" & .FIRM_Mail & "], '')) AS [EMAIL]" & vbCrLf &
-                         "  FROM [dbo].[" & .Table_FIRMEN & "] f" & vbCrLf &
-                         "    LEFT JOIN [dbo].[" & .Table_PERSONEN & "] p ON p.[" & .PERS_SID_Firma & "] = f.[" & .FIRM_SID & "]" & vbCrLf &
+                         "  FROM [dbo].[" & .Table_PERSONEN & "] p" & vbCrLf &
+                         "    LEFT JOIN [dbo].[" & .Table_FIRMEN & "] f ON p.[" & .PERS_SID_Firma & "] = f.[" & .FIRM_SID & "]" & vbCrLf &
                          " WHERE (p.[" & .PERS_SID & "] = " & objConnector.objDb.GetSQLGUID(SID_PERSON) & ")"
             ElseIf SID_ADRESSE.Trim.Length > 0 Then
                 ' Only the company row is read here, so the salutation and name columns are fixed
