@@ -294,7 +294,7 @@ Module modDateTime
             secs = 0
             mins += 1
         End If
-        If mins >= 59 Then
+        If mins >= 60 Then
             mins = 0
             hours += 1
         End If
