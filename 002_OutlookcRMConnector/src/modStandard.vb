@@ -136,7 +136,7 @@ Friend Module modStandard
 
     Friend Function Check_MailAddress(ByVal MailAddress As String) As Boolean
 
-        Return System.Text.RegularExpressions.Regex.IsMatch(MailAddress, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,4}|[0-9]{1,3})(\]?)$")
+        Return System.Text.RegularExpressions.Regex.IsMatch(MailAddress, "^([\w-\.]+)@((\[[0-9]{1,3}\.[0-9]{1,3}\.[0-9]{1,3}\.)|(([\w-]+\.)+))([a-zA-Z]{2,}|[0-9]{1,3})(\]?)$")
 
     End Function
 
@@ -153,6 +153,7 @@ Friend Module modStandard
                 If LinkType = SHORTCUT_TYPE.APPREF Then
                     ' Appref-Verknüpfung als Textdatei schreiben
                     My.Computer.FileSystem.WriteAllText(AddSlash(TargetFolder) & LinkName & ".appref-ms", LinkCommand, False)
+                    blnResult = True
                 Else
                     Try
                         ' Verknüpfung via WScript-Objekt erstellen
@@ -228,6 +229,8 @@ Friend Module modStandard
                     blnResult = True
                 End If
             End With
+        Catch
+            blnResult = False
         Finally
         End Try
 
