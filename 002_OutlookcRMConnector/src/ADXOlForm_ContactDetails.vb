@@ -556,6 +556,8 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
             Catch ex As Exception
                 ' On failure the SQL text is logged, and rows already added stay in the grid.
                 objLogger.Write(ex, "Query failed: " & strSQL, Thread.CurrentThread.ManagedThreadId.ToString)
+            Finally
+                rdrResults.Dispose()
             End Try
         End If
     End Sub

@@ -374,6 +374,8 @@ Public Class ADXOlForm_MailDetails
             Catch ex As Exception
                 ' On a query failure, rows added before the error stay in the grid.
                 objLogger.Write(ex, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+            Finally
+                objReader.Dispose()
             End Try
 
         End If
@@ -536,6 +538,8 @@ Public Class ADXOlForm_MailDetails
             End With
         Catch ex As Exception
             objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+        Finally
+            objReader.Dispose()
         End Try
 
     End Sub
