@@ -77,6 +77,7 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
     End Sub
 
     Private Sub ADXOlForm_ContactDetails_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
         Timer1.Enabled = False
         If thrdWatcher IsNot Nothing Then
             thrdWatcher.Abort()

@@ -15,6 +15,10 @@ Public Class ADXOlForm_MailDetails
         Language_Changed()
     End Sub
 
+    Private Sub ADXOlForm_MailDetails_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     Private Sub Language_Changed()
         ' Language changes
         btnApptTaskDlg.Text = GetCultureString("000281")

@@ -58,14 +58,13 @@ Partial Public Class clsPropPage_Contacts
         ' Without the ribbon tab visible, the page only shows lblNotSupported and stays disabled.
         If objOLAddinModule.AdxRibbonTab1.Visible Then
 
-            AddHandler LanguageChanged, AddressOf Language_Changed
-
             ConfigurePage()
 
             ' ConfigurePage disables the page when it cannot create objFolderSettings.
             ' Language_Changed ends in DisplaySettings, which needs that object, so it runs only
             ' on an enabled page.
             If Me.Enabled Then
+                AddHandler LanguageChanged, AddressOf Language_Changed
                 Language_Changed()
                 With UltraToolTipManager1
                     .InitialDelay = objConnector.Settings.TooltippDelay
@@ -190,6 +189,7 @@ Partial Public Class clsPropPage_Contacts
     End Sub
 
     Private Sub clsPropPage_Contacts_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
 
         objFolderSettings = Nothing
 

@@ -144,6 +144,7 @@ Public Class clsPropPage_Mails
     End Sub
 
     Private Sub clsPropPage_Mails_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
         objFolderSettings = Nothing
     End Sub
 

@@ -72,6 +72,10 @@ Public Class frmAssignApptTask
 
     End Sub
 
+    Private Sub frmAssignApptTask_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     ''' <summary>
     ''' Restores the position that FormClosing saves.
     ''' </summary>

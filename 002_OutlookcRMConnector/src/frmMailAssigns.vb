@@ -19,6 +19,10 @@ Public Class frmMailAssigns
         AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
         Me.Language_Changed()
     End Sub
+
+    Private Sub frmMailAssigns_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
     Private Sub Language_Changed()
         Me.Text = modLanguage.GetCultureString("000210")
         Button1.Text = modLanguage.GetCultureString("000114")

@@ -92,4 +92,8 @@ Partial Public Class frmOptions
             End If
         End Try
     End Sub
+
+    Private Sub frmOptions_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
 End Class

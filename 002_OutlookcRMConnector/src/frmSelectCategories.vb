@@ -24,6 +24,10 @@ Public Class frmSelectCategories
 
     End Sub
 
+    Private Sub frmSelectCategories_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     Private Sub Language_Changed()
         Me.Text = modLanguage.GetCultureString("000203") ' Kategoriezuordnung
         Button3.Text = modLanguage.GetCultureString("000101")

@@ -17,6 +17,10 @@ Public Class frmSelectcRMRecord
 
     End Sub
 
+    Private Sub frmSelectcRMRecord_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     Public SelectedRecord As UltraGridRow = Nothing
     Public SelectedRecords As List(Of UltraGridRow)
     ''' <summary>
