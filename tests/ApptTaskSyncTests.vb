@@ -213,7 +213,8 @@ Public Class ApptTaskSyncTests
     End Sub
 
     ''' <summary>A cRM change of a synced appointment: where the Outlook item is newer than the row, the row takes
-    ''' Outlook's values; a newer row now another employee's removes the appointment from Outlook.</summary>
+    ''' Outlook's values; a newer row without times makes it all-day on its one day; a newer row now another
+    ''' employee's removes the appointment from Outlook.</summary>
     <Fact>
     Public Sub CrmChange_NewerSideWins_OwnerChangeRemovesAppointment()
         Dim db As String = CrmSetup.NewDb("conf")
@@ -233,6 +234,11 @@ Public Class ApptTaskSyncTests
             CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET BETREFF = 'Planung alt' WHERE SID_KOMMUNIKATION = @p0", sid)
             LogRow(db, "Appointment", 2, sid)
             Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE SID_KOMMUNIKATION = @p0 AND BETREFF = 'Planung neu'", sid) = 1, 40))
+            ' a newer row without times: the appointment becomes all-day on its one day
+            CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET BEGINN_STD = NULL, ENDE_STD = NULL, LASTDAT = @p1 WHERE SID_KOMMUNIKATION = @p0", sid, Now.AddMinutes(5))
+            LogRow(db, "Appointment", 2, sid)
+            Assert.True(WaitFor(Function() find("Planung neu").AllDayEvent, 40))
+            Assert.Equal(#12/22/2026#, find("Planung neu").End)
 
             CrmSetup.Exec(db, "UPDATE KOMMUNIKATION SET CRMUSERNAME = 'other', LASTDAT = @p1 WHERE SID_KOMMUNIKATION = @p0", sid, Now.AddMinutes(5))
             LogRow(db, "Appointment", 2, sid)

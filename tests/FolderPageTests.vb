@@ -30,6 +30,10 @@ Public Class FolderPageTests
         SwitchTo(addin, inbox)
         Assert.True(addin.AdxRibbonButton3.Visible)
         Assert.True(addin.AdxRibbonButton3.Enabled)
+        ' the tasks folder's page: "alle Elemente" is kept as all items
+        Dim tasks As Outlook.MAPIFolder = ns.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderTasks)
+        ShowPage(Of clsPropPage_Tasks)(addin, tasks, Sub(page) page.cmbOLMode.SelectedIndex = 0)
+        Assert.Equal(CInt(EntryRecognition.All).ToString, New clsFolderSettings(tasks.EntryID).Item("SyncMode"))
         PickMode(addin, clsConnector.ConnectorMode.InActive)
         CloseOutlook(addin)
     End Sub
