@@ -77,6 +77,7 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
     End Sub
 
     Private Sub ADXOlForm_ContactDetails_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
         Timer1.Enabled = False
         If thrdWatcher IsNot Nothing Then
             thrdWatcher.Abort()
@@ -172,7 +173,11 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
         ' grid and Outlook work below runs there while the watcher thread waits.
         If Me.InvokeRequired Then
             Dim d = Sub() ConnectContact()
-            Me.Invoke(d)
+            Try
+                Me.Invoke(d)
+            Catch ex As Exception
+                objLogger.Write(ex, "", Thread.CurrentThread.ManagedThreadId.ToString)
+            End Try
         Else
             ' This Static local is kept per instance. A call that arrives while a run is in
             ' progress only logs and returns, so clearing and refilling the lists and grid never
@@ -181,6 +186,7 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
 
             If IsWorking = False Then
                 IsWorking = True
+                Try
 
                 Me.RegionState = ADXRegionState.Minimized
                 lstContactSIDs.Clear()
@@ -250,10 +256,12 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
                     End If
                 End If
 
+                Finally
                 ' The inspector is cleared after every run so the next run reads InspectorObj
                 ' again.
                 objInspector = Nothing
                 IsWorking = False
+                End Try
             Else
                 objLogger.Write("Skipped display update because already working",
                         UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_LEVEL_MESSAGE, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, System.Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString)
@@ -549,6 +557,8 @@ Public Class ADXOlForm_ContactDetails : Inherits ADXOlForm
             Catch ex As Exception
                 ' On failure the SQL text is logged, and rows already added stay in the grid.
                 objLogger.Write(ex, "Query failed: " & strSQL, Thread.CurrentThread.ManagedThreadId.ToString)
+            Finally
+                rdrResults.Dispose()
             End Try
         End If
     End Sub

@@ -15,6 +15,10 @@ Public Class ADXOlForm_MailDetails
         Language_Changed()
     End Sub
 
+    Private Sub ADXOlForm_MailDetails_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
+    End Sub
+
     Private Sub Language_Changed()
         ' Language changes
         btnApptTaskDlg.Text = GetCultureString("000281")
@@ -374,6 +378,8 @@ Public Class ADXOlForm_MailDetails
             Catch ex As Exception
                 ' On a query failure, rows added before the error stay in the grid.
                 objLogger.Write(ex, Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+            Finally
+                objReader.Dispose()
             End Try
 
         End If
@@ -536,6 +542,8 @@ Public Class ADXOlForm_MailDetails
             End With
         Catch ex As Exception
             objLogger.Write(ex, "", Threading.Thread.CurrentThread.ManagedThreadId.ToString)
+        Finally
+            objReader.Dispose()
         End Try
 
     End Sub

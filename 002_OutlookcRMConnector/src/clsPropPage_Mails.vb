@@ -47,12 +47,12 @@ Public Class clsPropPage_Mails
             lblNotSupported.Visible = True
             Me.Enabled = False
         Else
-            AddHandler LanguageChanged, AddressOf Language_Changed
             ConfigurePage()
             ' ConfigurePage leaves the page enabled only after DisplaySettings has run, that is,
             ' only once objFolderSettings exists. Language_Changed ends in DisplaySettings, which
             ' reads objFolderSettings.
             If Me.Enabled = True Then
+                AddHandler LanguageChanged, AddressOf Language_Changed
                 Language_Changed()
                 With UltraToolTipManager1
                     .InitialDelay = objConnector.Settings.TooltippDelay
@@ -144,6 +144,7 @@ Public Class clsPropPage_Mails
     End Sub
 
     Private Sub clsPropPage_Mails_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        RemoveHandler LanguageChanged, AddressOf Language_Changed
         objFolderSettings = Nothing
     End Sub
 
