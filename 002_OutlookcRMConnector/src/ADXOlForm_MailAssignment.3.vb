@@ -104,7 +104,7 @@ Partial Public Class ADXOlForm_MailAssignment
         ' afterwards.
         Timer1.Enabled = False
 
-        objLogger.Write("Releasing COM-Objects...", 3, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, _
+        objLogger.Write("Releasing COM-Objects...", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, _
             System.Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
         If thrdWatcher IsNot Nothing Then
             ' Each call to StartWatcher replaces thrdWatcher, so this aborts only the most
@@ -115,7 +115,7 @@ Partial Public Class ADXOlForm_MailAssignment
         objFormMailAssignment = Nothing
         ' Forces a collection right after the global form reference is cleared.
         GC.Collect()
-        objLogger.Write("COM-Objects released", 3, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, _
+        objLogger.Write("COM-Objects released", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, System.Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, _
             System.Reflection.MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
     End Sub
 

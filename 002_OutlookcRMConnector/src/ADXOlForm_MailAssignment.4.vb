@@ -30,16 +30,16 @@ Partial Public Class ADXOlForm_MailAssignment
             ' pass is running only logs and returns. Nothing is queued, so a missed change is
             ' picked up only if bolSelChange is True when the running pass ends.
             Static bolWorking As Boolean = False
-            objLogger.Write("Current mail/folder selection change-event occured", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+            objLogger.Write("Current mail/folder selection change-event occured", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
             If bolWorking = False Then
                 bolWorking = True
                 Try
                 ' Close the search drop-down before its underlying data is cleared or replaced.
                 Me.uddbSearch.CloseUp()
-                objLogger.Write("Starting event handling loop...", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                objLogger.Write("Starting event handling loop...", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                 Do
                     bolSelChange = False
-                    objLogger.Write("Event handling loop (re-)entered", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                    objLogger.Write("Event handling loop (re-)entered", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                     Dim strOldActiveTab As String = String.Empty
                     ' Reset each pass so the visibility check at the end reflects only this pass.
                     Me.objFolderSettings = Nothing
@@ -85,7 +85,7 @@ Partial Public Class ADXOlForm_MailAssignment
                                     intSelCount = objOLAddinModule.OutlookApp.ActiveExplorer().Selection.Count
                                 Else
                                     intSelCount = 0
-                                    objLogger.Write("Failed to access current mail selection", 0, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                    objLogger.Write("Failed to access current mail selection", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_ERROR, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                 End If
                                 If intSelCount > 0 Then
                                     Me.Enabled = True
@@ -123,16 +123,16 @@ Partial Public Class ADXOlForm_MailAssignment
                                     ' already show these mails. Only the controls are re-enabled.
                                     If strSelectionIDs = strLastSelectionIDs Then
                                         If Me.Enabled Then
-                                            objLogger.Write("Skipped display update because selection seems to be the same as before", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                            objLogger.Write("Skipped display update because selection seems to be the same as before", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                             Me.btnAssign.Enabled = True
                                             Me.UltraTabControl1.Enabled = True
                                         Else
-                                            objLogger.Write("Clearing last selection due to disabled panel (2)", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                            objLogger.Write("Clearing last selection due to disabled panel (2)", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                             strLastFolderID = ""
                                             strLastSelectionIDs = ""
                                         End If
                                     Else
-                                        objLogger.Write("Updating display with currently selected mail(s)...", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                        objLogger.Write("Updating display with currently selected mail(s)...", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                         ' All four lists and data sources are emptied before
                                         ' rebuilding, so rows from the previous selection cannot
                                         ' remain.
@@ -188,15 +188,15 @@ Partial Public Class ADXOlForm_MailAssignment
                                                 ' categories, contacts or links.
                                                 If bolHasCRMConcern = True Then
                                                     If bolShowCategories Then
-                                                        objLogger.Write("Adding categories of mail '" & objMailItem.Subject & "' to list...", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                                        objLogger.Write("Adding categories of mail '" & objMailItem.Subject & "' to list...", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                                         AddCategories(IsNullOrNothing(objMailItem.Categories, ""))
                                                     End If
                                                     Try
-                                                        objLogger.Write("Searching for Db infos of mail '" & objMailItem.Subject & "'", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                                        objLogger.Write("Searching for Db infos of mail '" & objMailItem.Subject & "'", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                                         GetMailInfo()
-                                                        objLogger.Write("Displaying concerns of mail '" & objMailItem.Subject & "'", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                                        objLogger.Write("Displaying concerns of mail '" & objMailItem.Subject & "'", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                                         Me.AddContacts(objMailItem)
-                                                        objLogger.Write("Displaying links of mail '" & objMailItem.Subject & "'", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                                        objLogger.Write("Displaying links of mail '" & objMailItem.Subject & "'", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                                         Me.AddLinks(objMailItem)
                                                     Catch ex As Exception
                                                         Me.Enabled = False
@@ -228,12 +228,12 @@ Partial Public Class ADXOlForm_MailAssignment
                                                 Me.UltraTabControl1.Tabs(strOldActiveTab).Active = True
                                                 Me.UltraTabControl1.SelectedTab = Me.UltraTabControl1.Tabs(strOldActiveTab)
                                             End If
-                                            objLogger.Write("Setting last selection to current selection", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                            objLogger.Write("Setting last selection to current selection", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                             ' The key is cached only after a successful draw.
                                             ' Every disabled or cleared path empties it instead.
                                             strLastSelectionIDs = strSelectionIDs
                                         Else
-                                            objLogger.Write("Clearing last selection due to disabled panel (1)", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                            objLogger.Write("Clearing last selection due to disabled panel (1)", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                             strLastFolderID = ""
                                             strLastSelectionIDs = ""
                                         End If
@@ -241,7 +241,7 @@ Partial Public Class ADXOlForm_MailAssignment
                                 Else
                                     ' An empty selection clears and disables the panel. Its
                                     ' visibility is left to the check at the end of the pass.
-                                    objLogger.Write("Skipped display update because current selection is empty", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                    objLogger.Write("Skipped display update because current selection is empty", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                     lstMailConcerns.Clear()
                                     lstMailLinks.Clear()
                                     lstContacts.Clear()
@@ -257,7 +257,7 @@ Partial Public Class ADXOlForm_MailAssignment
                             Else
                                 ' Not an included Mail folder: clear everything and drop the
                                 ' cached key.
-                                objLogger.Write("Clearing last selection due to unconfigured folder", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                                objLogger.Write("Clearing last selection due to unconfigured folder", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                                 lstMailConcerns.Clear()
                                 lstMailLinks.Clear()
                                 lstContacts.Clear()
@@ -272,7 +272,7 @@ Partial Public Class ADXOlForm_MailAssignment
                             End If
                         Else
                             ' No folder: clear everything and drop the cached key.
-                            objLogger.Write("Clearing last selection due to missing folder", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                            objLogger.Write("Clearing last selection due to missing folder", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                             lstMailConcerns.Clear()
                             lstMailLinks.Clear()
                             lstContacts.Clear()
@@ -288,7 +288,7 @@ Partial Public Class ADXOlForm_MailAssignment
                     Else
                         ' Inactive connector: clear everything and drop the cached key, so the
                         ' next active pass redraws.
-                        objLogger.Write("Clearing last selection due to inactive connector", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                        objLogger.Write("Clearing last selection due to inactive connector", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
                         lstMailConcerns.Clear()
                         lstMailLinks.Clear()
                         lstContacts.Clear()
@@ -322,7 +322,7 @@ Partial Public Class ADXOlForm_MailAssignment
                     bolWorking = False
                 End Try
             Else
-                objLogger.Write("Skipped display update because already working", 3, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
+                objLogger.Write("Skipped display update because already working", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_INFO, MethodBase.GetCurrentMethod().DeclaringType.Name, MethodBase.GetCurrentMethod().Name, Thread.CurrentThread.ManagedThreadId.ToString())
             End If
         End If
     End Sub

@@ -775,10 +775,10 @@ Public Class clsSyncAppts
                End With
             Else
                ' no startdate given
-               objLogger.Write("Empty start date for appointment '" & objDbRecord.ResultSet.Item(objConnector.Settings.KOMM_Betreff).ToString & "'", 0, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
+               objLogger.Write("Empty start date for appointment '" & objDbRecord.ResultSet.Item(objConnector.Settings.KOMM_Betreff).ToString & "'", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_ERROR, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
             End If
          Else
-            objLogger.Write("No default appointment folder specified", 0, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
+            objLogger.Write("No default appointment folder specified", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_ERROR, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
          End If
       Catch ex As Exception
          objLogger.Write(ex, "", Thread.CurrentThread.ManagedThreadId.ToString)
@@ -1398,7 +1398,7 @@ Public Class clsSyncAppts
                Catch
                End Try
             Else
-               objLogger.Write("Failed to load Outlook folder '" & KVP.Value & "'", 0, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
+               objLogger.Write("Failed to load Outlook folder '" & KVP.Value & "'", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_ERROR, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
             End If
          Next
 
@@ -1433,7 +1433,7 @@ Public Class clsSyncAppts
       Else
          Me.strProcessResult = GetCultureString("000397")
 
-         objLogger.Write("Failed to detect default Outlook appointment folder for synchronization", 0, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
+         objLogger.Write("Failed to detect default Outlook appointment folder for synchronization", UNI_Logger.Log.UNILOG_MSGLEVEL.UNILOG_ERROR, Reflection.MethodBase.GetCurrentMethod.DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod.Name, Thread.CurrentThread.ManagedThreadId.ToString)
       End If
 
       Return bolResult
