@@ -359,7 +359,7 @@ Public Class clsPropPage_Tasks
             If Val(objFolderSettings.Item("SyncMode")) = 0 Then
                 ' A SyncMode of 0 or empty gets "3" in memory. As with Mode, it is saved only
                 ' together with a later user edit.
-                objFolderSettings.Item("SyncMode") = "3" 'alle Elemente
+                objFolderSettings.Item("SyncMode") = "3" 'nur Elemente mit passender Kategorie
                 SignalizeChanges()
             End If
             'SyncMode

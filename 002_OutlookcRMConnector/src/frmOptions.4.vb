@@ -29,9 +29,9 @@ Partial Public Class frmOptions
 		' mode and the tabs that are shown.
 		With cmbWorkMode.Items
 			.Clear()
-			.Add(GetCultureString("000525")) 'Lokal
-			.Add(GetCultureString("000526")) 'Netzwerk
-			.Add(GetCultureString("000527")) 'Auto
+			.Add(GetCultureString("000525")) 'Netzwerk und lokal
+			.Add(GetCultureString("000526")) 'Nur Netzwerk
+			.Add(GetCultureString("000527")) 'Nur lokal
 		End With
 
 		' Each control gets its own UltraToolTipInfo instance, created fresh on every language
