@@ -1,6 +1,6 @@
 -- The cRM program's own tables, in T-SQL, as the SQL Server stand-in creates them in every new database
 -- (other than master) the first time a client names it. Table and column names are the first candidates
--- of the options dialog's automatic mapping (frmOptions.7 btnAutoModel), so it and the settings find them.
+-- of the options dialog's automatic mapping (frmOptions.AutoModel btnAutoModel), so it and the settings find them.
 -- Priorities and states are values of KOMMUNIKATION.PRIO and .STATUS, as the mapping expects.
 
 CREATE TABLE [dbo].[MITARBEITER] (
