@@ -33,7 +33,7 @@ Public Class ProjectWatchDog
         Dim LastCount As Integer = -1
         Dim ActCount As Integer = 0
         Dim Instance As Integer
-        Dim Threats() As Process
+        Dim Processes() As Process
         Dim bTermination As Boolean = False
 
         Thread.Sleep(SleepMilliSeconds)
@@ -42,11 +42,11 @@ Public Class ProjectWatchDog
                 ActCount = 0
                 Thread.Sleep(100)       'safety wait
                 App_DoEvents()
-                Threats = Process.GetProcessesByName("crm.ovl")
+                Processes = Process.GetProcessesByName("crm.ovl")
                 Try
-                    If Threats.Length > 0 Then
-                        For Instance = 0 To Threats.Length - 1
-                            With Threats(Instance)
+                    If Processes.Length > 0 Then
+                        For Instance = 0 To Processes.Length - 1
+                            With Processes(Instance)
                                 ' Case-insensitive prefix match on the window title. Processes
                                 ' without a main window title are not counted.
                                 If .MainWindowTitle.Length > 0 AndAlso .MainWindowTitle.ToUpper.StartsWith(WatchName.ToUpper) Then
@@ -56,10 +56,10 @@ Public Class ProjectWatchDog
                         Next
                     End If
                 Finally
-                    For Instance = 0 To Threats.Length - 1
-                        Threats(Instance).Dispose()
+                    For Instance = 0 To Processes.Length - 1
+                        Processes(Instance).Dispose()
                     Next
-                    Threats = Nothing
+                    Processes = Nothing
                 End Try
                 If ActCount <> LastCount Then
                     LastCount = ActCount
