@@ -115,12 +115,11 @@ Namespace Events
                 ' An Undefined source gives an empty key, so all such events share one key.
                 If Not Source = EventSource.Undefined Then
 
-                    ' CStr of an enum yields its number, which Enum.Parse accepts, so the key
-                    ' holds numeric values in the form "source|datatype|action|" rather than
-                    ' member names.
-                    MyEventKey = CStr(CInt([Enum].Parse(GetType(EventSource), CStr(Source)))) & "|" & _
-                            CStr(CInt([Enum].Parse(GetType(EventDataType), CStr(DataType)))) & "|" & _
-                           CStr(CInt([Enum].Parse(GetType(modConnector.EventActionType), CStr(ActionType)))) & "|"
+                    ' The key holds numeric values in the form "source|datatype|action|" rather
+                    ' than member names.
+                    MyEventKey = CStr(CInt(Source)) & "|" & _
+                            CStr(CInt(DataType)) & "|" & _
+                           CStr(CInt(ActionType)) & "|"
 
                     If Source = EventSource.cRM Then
                         ' This reads the TableName property, so a derived table name is always
