@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>Jobs 15/17, 18, 26: appointments and tasks synced both ways, full comparison, details panes.</summary>
+''' <summary>Appointments and tasks synced both ways, full comparison, details panes.</summary>
 Public Class ApptTaskSyncTests
 
     Public Sub New()
@@ -106,7 +106,7 @@ Public Class ApptTaskSyncTests
         End Try
     End Sub
 
-    ''' <summary>Job 26: an opened appointment and task linked to cRM rows (cRMSID) show the row, its contact and
+    ''' <summary>An opened appointment and task linked to cRM rows (cRMSID) show the row, its contact and
     ''' employee in their details panes; an unlinked appointment's pane stays hidden.</summary>
     <Fact>
     Public Sub OpenedSyncedApptAndTask_DetailsPanes()
@@ -138,7 +138,7 @@ Public Class ApptTaskSyncTests
         End Try
     End Sub
 
-    ''' <summary>Job 18: Cancel in the progress window stops the full comparison: it ends as aborted, the Outlook
+    ''' <summary>Cancel in the progress window stops the full comparison: it ends as aborted, the Outlook
     ''' items after the click and the cRM's side are not queued.</summary>
     <Fact>
     Public Sub BasicSync_CancelStopsEarly()

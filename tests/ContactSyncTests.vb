@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>Jobs 15/16, 18, 27: contacts synced both ways, full comparison, contact details pane.</summary>
+''' <summary>Contacts synced both ways, full comparison, contact details pane.</summary>
 Public Class ContactSyncTests
 
     Public Sub New()
@@ -27,7 +27,7 @@ Public Class ContactSyncTests
             Dim ct As Outlook.ContactItem = New Outlook.Application(store).Session.GetDefaultFolder(Outlook.OlDefaultFolders.olFolderContacts).Items(1)
             Assert.Equal(sid.ToUpper, ct.UserProperties.Find("cRMSIDP").Value.ToString.Trim("{"c, "}"c).ToUpper)
             Assert.Contains("Kunde", ct.Categories)
-            ' job 27: the opened contact's details pane shows its cRM person
+            ' the opened contact's details pane shows its cRM person
             DirectCast(ContactFolder(addin).Items(1), Outlook.ContactItem).Display()
             Assert.True(WaitFor(Function() Application.OpenForms.OfType(Of ADXOlForm_ContactDetails).Any(Function(f) f.cRMLinksDataSource.Rows.Count > 0), 20))
             Dim pane As ADXOlForm_ContactDetails = Application.OpenForms.OfType(Of ADXOlForm_ContactDetails).First

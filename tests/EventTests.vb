@@ -1,4 +1,4 @@
-''' <summary>Jobs 19, 20, 23: watched folders' events, the event queue's rules, pending dialogs.</summary>
+''' <summary>Watched folders' events, the event queue's rules, pending dialogs.</summary>
 Public Class EventTests
 
     Public Sub New()

@@ -1,6 +1,6 @@
 Imports System.Data.SqlClient
 
-''' <summary>Job 14: filing selected mails into the cRM, and the rules it rests on.</summary>
+''' <summary>Filing selected mails into the cRM, and the rules it rests on.</summary>
 Public Class FilingTests
 
     Public Sub New()

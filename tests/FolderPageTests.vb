@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>Job 30: the folder property pages; job 5: the ribbon follows the folder's settings on folder switch.</summary>
+''' <summary>The folder property pages; the ribbon follows the folder's settings on folder switch.</summary>
 Public Class FolderPageTests
 
     Public Sub New()

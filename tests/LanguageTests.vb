@@ -1,4 +1,4 @@
-''' <summary>Job 11: the UI texts from the language file (lng.de.resources in App_CommonPath(Languages)).</summary>
+''' <summary>The UI texts from the language file (lng.de.resources in App_CommonPath(Languages)).</summary>
 Public Class LanguageTests
 
     Public Sub New()

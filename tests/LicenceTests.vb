@@ -1,7 +1,7 @@
 Imports System.Reflection
 
-''' <summary>CheckLicenses and clsLicense on keys the program itself wrote (its trial); the about box (job 8);
-''' the heartbeat (job 22).</summary>
+''' <summary>CheckLicenses and clsLicense on keys the program itself wrote (its trial); the about box;
+''' the heartbeat.</summary>
 Public Class LicenceTests
 
     Public Sub New()
@@ -10,7 +10,7 @@ Public Class LicenceTests
 
     Private Const Lic As String = "selratec_WELROTRA_DbSys"
 
-    ''' <summary>Job 8 and the trial's rules: the key the program wrote reads as its own version, 3 users, 30 days;
+    ''' <summary>The about box and the trial's rules: the key the program wrote reads as its own version, 3 users, 30 days;
     ''' the about box shows it; a database that had a trial gets no second one.</summary>
     <Fact>
     Public Sub Trial_ReadByLicense_ShownInAboutBox_NotWrittenTwice()
@@ -66,7 +66,7 @@ Public Class LicenceTests
         End Try
     End Sub
 
-    ''' <summary>Job 22: the 5-minute timer's tick refreshes this client's access row and drops the abandoned ones.</summary>
+    ''' <summary>The 5-minute timer's tick refreshes this client's access row and drops the abandoned ones.</summary>
     <Fact>
     Public Sub Heartbeat_RefreshesOwnAccessRow_DropsStaleOnes()
         Dim addin As AddinModule = StartActive("crm_lic3")

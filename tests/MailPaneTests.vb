@@ -1,6 +1,6 @@
 Imports Infragistics.Win.UltraWinGrid
 
-''' <summary>Jobs 24, 25, 28, 29, 31: the mail panes, the journal and the appointment/task for a filed mail;
+''' <summary>The mail panes, the journal and the appointment/task for a filed mail;
 ''' the categories and links that filing sets and the assignment pane changes.</summary>
 Public Class MailPaneTests
 
@@ -8,7 +8,7 @@ Public Class MailPaneTests
         NewProcess()
     End Sub
 
-    ''' <summary>Job 24: the pane lists the cRM contacts of the selected filed mail, checked where assigned;
+    ''' <summary>The pane lists the cRM contacts of the selected filed mail, checked where assigned;
     ''' unchecking one and Assign removes that assignment; checking it again and Assign brings it back.</summary>
     <Fact>
     Public Sub AssignmentPane_ShowsContacts_UnassignRemovesRow_ReassignAddsIt()
@@ -42,7 +42,7 @@ Public Class MailPaneTests
         End Try
     End Sub
 
-    ''' <summary>Job 24: the toolbar search adds persons and companies (frmSelectcRMRecord, several picked); the
+    ''' <summary>The toolbar search adds persons and companies (frmSelectcRMRecord, several picked); the
     ''' context menu and the Delete key remove added ones (confirmed); Assign files the mail for the rest. A
     ''' double-click writes the record's .crx file; a dragged splitter is kept in the settings.</summary>
     <Fact>
@@ -127,7 +127,7 @@ Public Class MailPaneTests
         End Try
     End Sub
 
-    ''' <summary>Job 31 on filing: with 'ask for appointments/tasks on filing', the dialog after filing saves a task
+    ''' <summary>On filing: with 'ask for appointments/tasks on filing', the dialog after filing saves a task
     ''' that takes the links of the mail's row (its project).</summary>
     <Fact>
     Public Sub Links_TaskAfterFiling_TakesMailsProject()
@@ -202,7 +202,7 @@ Public Class MailPaneTests
             Dim frm As frmJournal = Application.OpenForms.OfType(Of frmJournal).Single
             Assert.True(WaitFor(Function() frm.grdJournal.Rows.Cast(Of DataGridViewRow).Any(Function(r) r.Cells.Cast(Of DataGridViewCell).Any(Function(c) If(c.Value, "").ToString = "Angebot")), 10))
             frm.Close()
-            ' job 31: a task for the filed mail from the pane's button, saved and closed
+            ' a task for the filed mail from the pane's button, saved and closed
             Using d As New DialogAnswerer(Function(f) If(TypeOf f Is frmAssignApptTask, SaveTask(f), DialogResult.OK))
                 pane.btnApptTaskDlg.PerformClick()
             End Using
@@ -213,7 +213,7 @@ Public Class MailPaneTests
         End Try
     End Sub
 
-    ''' <summary>Job 28: an opened post whose cRMSID names a filed row shows the row's contact in its details pane.</summary>
+    ''' <summary>An opened post whose cRMSID names a filed row shows the row's contact in its details pane.</summary>
     <Fact>
     Public Sub OpenedFiledPost_ReportDetailsPane()
         Dim db As String = CrmSetup.NewDb("post")

@@ -1,7 +1,7 @@
 Imports System.Data.SqlClient
 Imports System.Net.NetworkInformation
 
-''' <summary>Jobs 2-4: the work mode picked in the ribbon, the network's coming and going, the allowed modes;
+''' <summary>The work mode picked in the ribbon, the network's coming and going, the allowed modes;
 ''' CheckUNITables' find-or-create on the SQL Server stand-in.</summary>
 Public Class ModeTests
 
@@ -9,7 +9,7 @@ Public Class ModeTests
         NewProcess()
     End Sub
 
-    ''' <summary>Job 2 as a new user meets it, then at the next start.</summary>
+    ''' <summary>The work mode as a new user meets it, then at the next start.</summary>
     <Fact>
     Public Sub PickNetwork_ConnectsCreatesTablesAndRunsTrial_NextStartFindsThem()
         Dim addin As AddinModule = StartAddin()
@@ -109,7 +109,7 @@ Public Class ModeTests
         End Try
     End Sub
 
-    ''' <summary>Job 3: network down asks to go local (Yes: local mode); network up switches back by itself.</summary>
+    ''' <summary>Network down asks to go local (Yes: local mode); network up switches back by itself.</summary>
     <Fact>
     Public Sub NetworkDownAndUp_TogglesLocalAndNetwork()
         Dim addin As AddinModule = StartActive("crm_mode4")
@@ -138,7 +138,7 @@ Public Class ModeTests
         End Try
     End Sub
 
-    ''' <summary>Job 4: a change of the allowed modes reloads the drop-down and ends the active mode.</summary>
+    ''' <summary>A change of the allowed modes reloads the drop-down and ends the active mode.</summary>
     <Fact>
     Public Sub AllowedModesChanged_ReloadsModesAndDeactivates()
         Dim addin As AddinModule = StartActive("crm_mode5")

@@ -1,6 +1,6 @@
 Imports Microsoft.Win32
 
-''' <summary>Job 10: the options dialog.</summary>
+''' <summary>The options dialog.</summary>
 Public Class OptionsTests
 
     Public Sub New()

@@ -1,14 +1,14 @@
 Imports System.Collections
 Imports System.Drawing
 
-''' <summary>The ribbon's commands (jobs 6, 7, 9), the colour scheme (job 12) and the installer (job 13).</summary>
+''' <summary>The ribbon's commands, the colour scheme and the installer.</summary>
 Public Class RibbonTests
 
     Public Sub New()
         NewProcess()
     End Sub
 
-    ''' <summary>Job 6: the event log shows the mode, server and database.</summary>
+    ''' <summary>The event log shows the mode, server and database.</summary>
     <Fact>
     Public Sub EventLog_ShowsModeServerAndDatabase()
         Dim addin As AddinModule = StartActive("crm_rib1")
@@ -26,7 +26,7 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 7: the update check logs an unreachable server; with the vendor's host name led to a web server
+    ''' <summary>The update check logs an unreachable server; with the vendor's host name led to a web server
     ''' of this machine (in this process: no change to the system's name resolution) it reads the version served
     ''' there and tells the user, each of three checks in a row (a response left open holds one of the two
     ''' connections to the host, and the third check would wait for one).</summary>
@@ -85,7 +85,7 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 9: without the manual in the Docs folder the user is told it could not be opened.</summary>
+    ''' <summary>Without the manual in the Docs folder the user is told it could not be opened.</summary>
     <Fact>
     Public Sub UserManual_Missing_UserIsTold()
         Dim addin As AddinModule = StartAddin()
@@ -100,7 +100,7 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 12: Office's theme picked in the explorer: the shipped style file of the scheme in the Styles folder
+    ''' <summary>Office's theme picked in the explorer: the shipped style file of the scheme in the Styles folder
     ''' and the panes' colour.</summary>
     <Fact>
     Public Sub ColorScheme_LoadsStyleFileOfTheScheme()
@@ -116,7 +116,7 @@ Public Class RibbonTests
         End Try
     End Sub
 
-    ''' <summary>Job 13: registered with Outlook by ProgId and removed again (Mono keeps the machine's registry in
+    ''' <summary>Registered with Outlook by ProgId and removed again (Mono keeps the machine's registry in
     ''' a file); the installer's uninstall.</summary>
     <Fact>
     Public Sub Register_Unregister_Uninstall()

@@ -1,6 +1,6 @@
 Imports AddinExpress.MSO
 
-''' <summary>Job 1: the add-in loaded by the host example, started and shut down.</summary>
+''' <summary>The add-in loaded by the host example, started and shut down.</summary>
 Public Class StartTests
 
     Public Sub New()
