@@ -13,9 +13,11 @@ Public Class LoggerTests
 
     Private Sub WriteConfig(DebugLevel As Integer, Mode As String, Optional MaxMbs As Integer = 3)
         Directory.CreateDirectory(strLogDir)
-        File.WriteAllText(strConfig, "<Settings><LogFilePath>" & strLogDir & "</LogFilePath><DebugLevel>" & DebugLevel &
+        ' written beside it and renamed over it: a worker reading a half-written file shows the XML error box
+        File.WriteAllText(strConfig & ".new", "<Settings><LogFilePath>" & strLogDir & "</LogFilePath><DebugLevel>" & DebugLevel &
                           "</DebugLevel><PauseSeconds>1</PauseSeconds><MaxMessagesPerWrite>500</MaxMessagesPerWrite><LogFileMode>" & Mode &
                           "</LogFileMode><LogFileMaxMbs>" & MaxMbs & "</LogFileMaxMbs><SafeLog>0</SafeLog><Encoding>UTF8</Encoding></Settings>")
+        If File.Exists(strConfig) Then File.Replace(strConfig & ".new", strConfig, Nothing) Else File.Move(strConfig & ".new", strConfig)
     End Sub
 
     Private Function WaitForText(FileName As String, Text As String) As String
@@ -69,8 +71,12 @@ Public Class LoggerTests
                 objLog.Write("entry" & i & " " & strBlock, Log.UNILOG_MSGLEVEL.Info, "Mod", "Proc")
             Next
             objLog.Write("last-entry", Log.UNILOG_MSGLEVEL.Info, "Mod", "Proc")
+            ' the worker cuts the file right after the round's append, so the cut may come a moment later
             Dim strData As String = WaitForText("debug.log", "last-entry")
-            Assert.True(strData.Length <= 1024 * 1024)
+            Assert.True(WaitFor(Function()
+                                    strData = File.ReadAllText(Path.Combine(strLogDir, "debug.log"))
+                                    Return strData.Contains("last-entry") AndAlso strData.Length <= 1024 * 1024
+                                End Function, 10))
             Assert.DoesNotContain("°|°entry1 ", strData)
             ' nach dem Schnitt beginnt die Datei mit einem ganzen Eintrag
             Assert.Matches("^\d\d\.\d\d\.\d{4} ", strData)
