@@ -76,19 +76,12 @@ Public Class clsEMLReader
             Catch ex As ArgumentException
             End Try
         End If
-        Dim sMessage As String = String.Empty
-        Using theReader As IO.StreamReader = New IO.StreamReader(view.ContentStream, enc)
-            sMessage = theReader.ReadToEnd()
-            view.ContentStream.Seek(0, IO.SeekOrigin.Begin)
-            view.ContentStream.Close()
-        End Using
-
-        Return sMessage
+        Return StreamToString(view.ContentStream, enc)
     End Function
 
-    Private Shared Function StreamToString(ByVal stream As IO.Stream) As String
+    Private Shared Function StreamToString(ByVal stream As IO.Stream, ByVal enc As System.Text.Encoding) As String
         Dim sMessage As String = String.Empty
-        Using theReader As IO.StreamReader = New IO.StreamReader(stream)
+        Using theReader As IO.StreamReader = New IO.StreamReader(stream, enc)
             sMessage = theReader.ReadToEnd()
             stream.Seek(0, IO.SeekOrigin.Begin)
             stream.Close()
