@@ -42,7 +42,6 @@ Partial Public Class ADXOlForm_MailAssignment
         ' Subscribed before the direct Language_Changed call below, so the initial texts and any
         ' later language switch both go through the same handler.
         AddHandler modLanguage.LanguageChanged, AddressOf Language_Changed
-        AddHandler Me.Disposed, Sub(s, e) RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
         ' Shared reference to the pane; a later instance replaces it, so it always points to the
         ' most recently created one.
         objFormMailAssignment = Me

@@ -100,6 +100,7 @@ Partial Public Class ADXOlForm_MailAssignment
     End Sub
 
     Private Sub ADXOlForm_MailAssignment_Disposed(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Disposed
+        RemoveHandler modLanguage.LanguageChanged, AddressOf Language_Changed
         ' The timer is stopped before the thread is aborted, so no tick can start a new watcher
         ' afterwards.
         Timer1.Enabled = False
