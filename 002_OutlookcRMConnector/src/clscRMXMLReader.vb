@@ -241,7 +241,7 @@ Public Class clscRMXMLReader
                         .Parent = CurrentNode
                         .Depth = CurrentNode.Depth + 1
                         ' The name attribute wins over the tag name.
-                        If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&") Else If TagName.Length > 0 Then .Name = TagName.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
+                        If NameAttrib.Length > 0 Then .Name = Unescape(NameAttrib) Else If TagName.Length > 0 Then .Name = Unescape(TagName)
                     End With
                     CurrentNode.Childs.Add(NewNode)
                     ReadPosition = m.Index + m.Length
@@ -256,8 +256,8 @@ Public Class clscRMXMLReader
                             ' The name comes from the opening tag's name attribute, still held
                             ' in NameAttrib because GetTagElements finds nothing in a closing
                             ' tag.
-                            .Value = Data.Substring(ReadPosition, m.Index - ReadPosition).Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
-                            If NameAttrib.Length > 0 Then .Name = NameAttrib.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
+                            .Value = Unescape(Data.Substring(ReadPosition, m.Index - ReadPosition))
+                            If NameAttrib.Length > 0 Then .Name = Unescape(NameAttrib)
                         End With
                         CurrentNode.Childs.Add(NewItem)
                         ReadPosition = m.Index + m.Length
@@ -273,6 +273,11 @@ Public Class clscRMXMLReader
         ' ends after a closing tag at local 45 leaves 165.
         ReadPosition += DeltaReadPos
     End Sub
+
+    ''' <summary>Decodes the entities that ParseData leaves encoded; &amp; last, so "&amp;lt;" stays "&lt;".</summary>
+    Private Shared Function Unescape(ByVal Text As String) As String
+        Return Text.Replace("&lt;", "<").Replace("&gt;", ">").Replace("&quot;", """").Replace("&amp;", "&")
+    End Function
 
     Private Sub GetTagElements(ByRef TagName As String, ByRef NameAttrib As String)
         ' Matches either the tag word after "<" or a whitespace-led attr="value" pair. Only a
