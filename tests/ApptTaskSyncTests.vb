@@ -100,6 +100,13 @@ Public Class ApptTaskSyncTests
                 Assert.True(WaitFor(Function() CrmSetup.Count(db, "SELECT COUNT(*) FROM KOMMUNIKATION WHERE BETREFF = 'Jahresgespräch'") = 1, 30))
                 ' the comparison ends with its report
                 Assert.True(WaitFor(Function() d.Messages.ToArray.Contains(CrmSetup.SyncReport("000410")), 60))
+                ' an appointments and a tasks comparison asked right after each other: each compares its own kind
+                NewCrmRow(db, "Termin", "Messe 2")
+                objEventBuffer.SetEvent("0|3|5|#||")
+                objEventBuffer.SetEvent("0|4|5|#||")
+                Assert.True(WaitFor(Function() cal.Items.Cast(Of Outlook.AppointmentItem).Any(Function(a) a.Subject = "Messe 2"), 60))
+                ' both end with their report (the tasks folder is not synced: aborted)
+                Assert.True(WaitFor(Function() d.Messages.ToArray.Count(Function(m) {CrmSetup.SyncReport("000410"), CrmSetup.SyncReport("000409")}.Contains(m)) = 3, 60))
             End Using
         Finally
             Finish(addin)

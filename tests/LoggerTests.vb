@@ -11,12 +11,12 @@ Public Class LoggerTests
     Private ReadOnly strLogDir As String = Path.Combine(Path.GetTempPath(), "unilog_" & Guid.NewGuid.ToString("N"))
     Private ReadOnly strConfig As String = Path.Combine(Path.GetDirectoryName(GetType(LoggerTests).Assembly.Location), "UNI_Logger.config")
 
-    Private Sub WriteConfig(DebugLevel As Integer, Mode As String, Optional MaxMbs As Integer = 3)
+    Private Sub WriteConfig(DebugLevel As Integer, Mode As String, Optional MaxMbs As Integer = 3, Optional SafeLog As Integer = 0)
         Directory.CreateDirectory(strLogDir)
         ' written beside it and renamed over it: a worker reading a half-written file shows the XML error box
         File.WriteAllText(strConfig & ".new", "<Settings><LogFilePath>" & strLogDir & "</LogFilePath><DebugLevel>" & DebugLevel &
                           "</DebugLevel><PauseSeconds>1</PauseSeconds><MaxMessagesPerWrite>500</MaxMessagesPerWrite><LogFileMode>" & Mode &
-                          "</LogFileMode><LogFileMaxMbs>" & MaxMbs & "</LogFileMaxMbs><SafeLog>0</SafeLog><Encoding>UTF8</Encoding></Settings>")
+                          "</LogFileMode><LogFileMaxMbs>" & MaxMbs & "</LogFileMaxMbs><SafeLog>" & SafeLog & "</SafeLog><Encoding>UTF8</Encoding></Settings>")
         If File.Exists(strConfig) Then File.Replace(strConfig & ".new", strConfig, Nothing) Else File.Move(strConfig & ".new", strConfig)
     End Sub
 
@@ -45,7 +45,27 @@ Public Class LoggerTests
             Assert.Contains("°|°Warnung°|°warning-msg", strData)
             Assert.DoesNotContain("info-msg", strData)
             Assert.DoesNotContain("detail-msg", strData)
+            ' messages from several threads while the worker takes them: each arrives once
+            Dim lstThreads As List(Of Thread) = Enumerable.Range(1, 4).Select(Function(n) New Thread(Sub()
+                                                                                                          For i As Integer = 1 To 1000
+                                                                                                              objLog.Write("t" & n & "-" & i & "!", Log.UNILOG_MSGLEVEL.UNILOG_ERROR, "Mod", "Proc")
+                                                                                                          Next
+                                                                                                      End Sub)).ToList
+            lstThreads.ForEach(Sub(t) t.Start())
+            lstThreads.ForEach(Sub(t) t.Join())
+                        Assert.True(WaitFor(Function()
+                                    strData = File.ReadAllText(Path.Combine(strLogDir, "debug.log"))
+                                    Return Enumerable.Range(1, 4).All(Function(n) strData.Contains("t" & n & "-1000!"))
+                                End Function, 20))
+            Assert.Equal(4000, Text.RegularExpressions.Regex.Matches(strData, "°t\d-\d+!").Count)
         End Using
+        ' with SafeLog, what is still buffered at Dispose goes to the worker's file
+        WriteConfig(2, "MaxSize", SafeLog:=1)
+        Dim objSafe As New Log
+        Thread.Sleep(300)
+        objSafe.Write("buffered-msg", Log.UNILOG_MSGLEVEL.UNILOG_ERROR, "Mod", "Proc")
+        objSafe.Dispose()
+        Assert.Contains("buffered-msg", File.ReadAllText(Path.Combine(strLogDir, "debug.log")))
     End Sub
 
     <Fact>

@@ -87,6 +87,10 @@ Public Class MailPaneTests
             Dim strContent As String = File.ReadAllText(strCrx)
             Assert.Contains("<item name=""PKValue"">" & GUID_SQL2cRM(CrmSetup.PersonSid(db, "Muster")) & "</item>", strContent, StringComparison.OrdinalIgnoreCase)
             Assert.Contains("<item name=""View"">Personen</item>", strContent)
+            ' an employee's record opens in the employee view
+            objConnector.Settings.cRM_EmployeeView = "Mitarbeiter"
+            GetType(ADXOlForm_MailAssignment).GetMethod("ShowcRMEntry", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pane, {objConnector.Settings.Table_EMP, CrmSetup.Exec(db, "SELECT CAST(SID_MITARBEITER AS nvarchar(40)) FROM MITARBEITER").ToString})
+            Assert.Contains("<item name=""View"">Mitarbeiter</item>", File.ReadAllText(strCrx))
 
             ' the contacts splitter dragged: its position kept for the next pane
             pane.UltraSplitter1.SplitPosition = 150
@@ -256,10 +260,12 @@ Public Class MailPaneTests
         Return addin
     End Function
 
-    ''' <summary>The user's choice in frmAssignApptTask: type task, Save and close.</summary>
+    ''' <summary>The user's choice in frmAssignApptTask: type task, a language change, Save and close.</summary>
     Private Shared Function SaveTask(Dialog As frmAssignApptTask) As DialogResult
         Dialog.Invoke(New MethodInvoker(Sub()
                                             Dialog.cmbType.SelectedItem = GetCultureString("000248")
+                                            ' the language changed while the dialog is open: the type stays picked
+                                            GetType(frmAssignApptTask).GetMethod("Language_Changed", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Dialog, Nothing)
                                             DirectCast(FindControls(Of Control)(Dialog, Function(c) c.Name = "btnSaveAndClose").Single, IButtonControl).PerformClick()
                                         End Sub))
         Return DialogResult.OK

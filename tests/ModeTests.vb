@@ -35,6 +35,13 @@ Public Class ModeTests
             Assert.Equal(1, CInt(SqlValue("crm_mode1", "SELECT COUNT(*) FROM " & strTABLE_LIC & " WHERE EntryType = 'License'")))
             Assert.Equal(1, CInt(SqlValue("crm_mode1", "SELECT COUNT(*) FROM " & strTABLE_LIC & " WHERE EntryType = 'Access'")))
             Assert.NotNull(objEventBuffer)
+            ' a contacts folder of a cRM without a companies and a communication table is watched too
+            objConnector.Settings.cRM_NetUser = "tester"
+            Dim objWatch As New clsDb_UNI(objConnector.objDb)
+            Assert.True(objWatch.TraceActivity({"PERSONEN", ""}, {"Contact"}, Nothing, Nothing))
+            objWatch.StopTracing()
+            ' a key in binary form stays as it is
+            Assert.Equal("0x0A0B", objConnector.objDb.GetSQLGUID("0x0A0B"))
             PickMode(addin, clsConnector.ConnectorMode.InActive)
             Assert.Equal(clsConnector.ConnectorMode.InActive, objConnector.CurrentMode)
             Assert.Null(objEventBuffer)
@@ -119,10 +126,16 @@ Public Class ModeTests
             .Mode_AutoSwitch = False
         End With
         Try
-            Using d As New DialogAnswerer(DialogResult.Yes)
+            ' asked on the UI thread, though the change comes on another
+            Dim intAsked As Integer
+            Using d As New DialogAnswerer(Function(f)
+                                              intAsked = CInt(f.Invoke(Function() Threading.Thread.CurrentThread.ManagedThreadId))
+                                              Return DialogResult.Yes
+                                          End Function)
                 NetworkChanged(addin, False)
                 Assert.Equal(GetCultureString("000048"), d.Messages.First)
             End Using
+            Assert.Equal(Threading.Thread.CurrentThread.ManagedThreadId, intAsked)
             Assert.Equal(clsConnector.ConnectorMode.Local, objConnector.CurrentMode)
             Assert.Equal("crm_mode4local", objConnector.objDb.DatabaseName)
             objConnector.Settings.Mode_AutoSwitch = True
@@ -153,10 +166,13 @@ Public Class ModeTests
         Assert.Equal(3, addin.AdxRibbonDropDown1.Items.Count)
     End Sub
 
-    ''' <summary>Raises the network change the way NetworkChange does (its arguments have no public constructor).</summary>
+    ''' <summary>Raises the network change the way NetworkChange does, on a thread of its own (its arguments have no
+    ''' public constructor).</summary>
     Private Sub NetworkChanged(Addin As AddinModule, Available As Boolean)
         Dim e As Object = Activator.CreateInstance(GetType(NetworkAvailabilityEventArgs), Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance, Nothing, {Available}, Nothing)
-        GetType(AddinModule).GetMethod("NetworkAvailabilityChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Addin, {Nothing, e})
+        Dim t As New Threading.Thread(Sub() GetType(AddinModule).GetMethod("NetworkAvailabilityChanged", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Addin, {Nothing, e}))
+        t.Start()
+        t.Join()
         Application.DoEvents()
     End Sub
 

@@ -84,11 +84,13 @@ Public Class OptionsTests
         Dim strProject As String = WriteProject(db)
         Dim addin As AddinModule = StartAddin()
         UseNetworkDb(db)
+        objConnector.Settings.PERS_Kennung = "KUNDENNUMM" : objConnector.Settings.FIRM_Kennung = "FIRMA2"
         Using d As New DialogAnswerer(AddressOf Answer)
             OnModal(Of frmOptions)(Sub() ClickButton(addin.OutlookApp.ActiveExplorer().Window, addin.AdxRibbonButton9.Caption),
                 Sub(frm)
                     frm.txtProjectPath_Net.Text = strProject
                     PickTab(frm, "UltraTabControl1", "General")
+                    Assert.Equal("FIRMA2", GridRow(frm, "FIRM_Kennung").Cells("Value").Value.ToString)
                     GridRow(frm, "TooltippDuration").Cells("Value").Value = 12
                     PickTab(frm, "UltraTabControl2", "Project")
                     frm.btnSaveSettings.PerformClick()

@@ -234,6 +234,7 @@ Public Class Log
     Private lngCounter As Long = 0
     Private frmLog As frmDebLog = Nothing
     Private colMessages As Collection = Nothing
+    Private strLogFile As String = ""
     Private objSettings As Log.Settings = Nothing
     Private thrdLogTracer As Thread
     Private bolConfigFound As Boolean = False
@@ -305,11 +306,14 @@ Public Class Log
                                 ' wenn SafeLog und noch Daten vorhanden sind, diese wegschreiben
                                 Dim strData As String = ""
                                 Dim strMessage As String
-                                For Each strMessage In colMessages
-                                    strData &= strMessage & vbNewLine
-                                Next
+                                SyncLock colMessages
+                                    For Each strMessage In colMessages
+                                        strData &= strMessage & vbNewLine
+                                    Next
+                                End SyncLock
 
-                                My.Computer.FileSystem.WriteAllText(objSettings.LogFilePath, strData, True, objSettings.Encoding)
+                                ' LogFilePath is the log folder; the file is the one the worker wrote last.
+                                My.Computer.FileSystem.WriteAllText(strLogFile, strData, True, objSettings.Encoding)
                             End If
 
                             Me.colMessages.Clear()
@@ -409,8 +413,11 @@ Public Class Log
 
         Try
             ' If the buffer cannot take the message, it is appended straight to the file together
-            ' with the error. This is retried up to 101 times, 100 ms apart.
-            colMessages.Add(Message)
+            ' with the error. This is retried up to 101 times, 100 ms apart. The worker takes the
+            ' buffer's lock as well.
+            SyncLock colMessages
+                colMessages.Add(Message)
+            End SyncLock
         Catch ex2 As Exception
             For retry As Integer = 0 To 100
                 Try
@@ -500,6 +507,7 @@ Public Class Log
                 ' Any other mode, including MaxSize, writes to debug.log in the log directory.
                 Case Else : logpath = Path.Combine(logpath, "debug.log")
             End Select
+            strLogFile = logpath
 
             Try
                 Dim nCount As Integer = 0
@@ -510,7 +518,9 @@ Public Class Log
                 ' eigene Prüfung bzgl. Zuweisen des Loglevels auf NOLOG-Constant:
                 If objSettings.DebugLevel = -1 Then
                     ' alle Meldungen aus dem Puffer löschen
-                    Me.colMessages.Clear()
+                    SyncLock Me.colMessages
+                        Me.colMessages.Clear()
+                    End SyncLock
                 Else ' ansonsten wie gewohnt: LogTracking durchführen
 
                     ' bis zu <MaxMessagesPerWrite> aus dem Buffer abholen
@@ -522,10 +532,12 @@ Public Class Log
                             ' indexes start at 1.
                             If intCount > objSettings.MaxMessagesPerWrite Then intCount = objSettings.MaxMessagesPerWrite
                             Try
-                                For i As Integer = 1 To intCount
-                                    nCount += 1
-                                    strData += .Item(i) & vbCrLf
-                                Next
+                                SyncLock Me.colMessages
+                                    For i As Integer = 1 To intCount
+                                        nCount += 1
+                                        strData += .Item(i) & vbCrLf
+                                    Next
+                                End SyncLock
                             Catch ex2 As Exception
                                 ' If reading the batch fails, the error goes out with counter 0.
                                 ' nCount is reset so nothing is removed, and the messages stay for
@@ -546,7 +558,9 @@ Public Class Log
                                 ' succeeded, so a failed write leaves them in the buffer for the
                                 ' next round. Write adds new messages at the end, so removing
                                 ' index 1 nCount times takes exactly the batch that was written.
-                                Me.colMessages.Remove(1)
+                                SyncLock Me.colMessages
+                                    Me.colMessages.Remove(1)
+                                End SyncLock
                                 nCount -= 1
                             End While
                         Catch ex2 As Exception

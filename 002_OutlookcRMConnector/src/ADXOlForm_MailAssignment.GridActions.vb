@@ -165,6 +165,7 @@ Partial Public Class ADXOlForm_MailAssignment
 
                 Case objConnector.Settings.Table_EMP.ToUpper
                     FieldName = GetEmpRelFieldByValue(SID)
+                    ViewNumber = objConnector.Settings.cRM_EmployeeView
 
                 Case Else
                     ' Checks the ten link slots in order and stops at the first match. Within a

@@ -1427,10 +1427,11 @@ Public Class AddinModule
 	''' <param name="e">Network availability event args</param>
 	Private Sub NetworkAvailabilityChanged(sender As Object, e As System.Net.NetworkInformation.NetworkAvailabilityEventArgs)
 		' NetworkChange raises this event on a background thread, not on the Outlook UI thread. It
-		' can still arrive until TerminateAddIn removes the handler.
-		If Val(OutlookApp.Version) < intOLMinVersion OrElse bolTerminating Then Return
+		' can still arrive until TerminateAddIn removes the handler, or after a failed start.
+		If Val(OutlookApp.Version) < intOLMinVersion OrElse bolTerminating OrElse objConnector Is Nothing OrElse Not objConnector.Ready Then Return
 		objConnector.Settings.NetworkAvailable = e.IsAvailable
-		Toggle_Network()
+		' The mode switch, its question and the ribbon run on the UI thread.
+		objFormsManager.RunOnUIThread(Sub() If Not bolTerminating Then Toggle_Network())
 	End Sub
 
 	''' <summary>

@@ -139,7 +139,7 @@ Public Class clscRM_Environment
         ' -1 means no free slot has been seen yet. -2 means the path is already in the list and
         ' nothing must be written.
         Dim iIndexFree As Integer = -1
-        Dim objKey As RegistryKey = Registry.CurrentUser.OpenSubKey("Software\combit\combit Relationship Manager\Recent File List", True)
+        Dim objKey As RegistryKey = Registry.CurrentUser.CreateSubKey("Software\combit\combit Relationship Manager\Recent File List")
 
         ' Gaps are skipped while scanning, so an existing entry after a free slot is still found.
         ' Past File99 the scan stops at the first empty slot.

@@ -676,6 +676,8 @@ Public Class clsDb_SQL
             Else
                 If Content.StartsWith("0x") = False Then
                     result = "0x" & Content
+                Else
+                    result = Content
                 End If
             End If
         End If
@@ -1287,7 +1289,7 @@ Public Class clsDb_SQL
                         Next
 
                         '   Prozedur ausführen
-                        .ExecuteReader()
+                        .ExecuteNonQuery()
 
                         '   Übergebene Struktur mit den Ergebnis-Werten aktualisieren
                         For i As Integer = 0 To Parameters.GetUpperBound(0)
@@ -1344,8 +1346,8 @@ Public Class clsDb_SQL
                 '   Semikolon separierte Auflistung der einzelnen Parameter-Attribute
                 Dim arrTmp2() As String = arrTmp1(i).Split(";")
 
-                '   Mindestens Name und Quell-Feld müssen angegeben sein
-                If arrTmp2.Length > 0 Then
+                '   Alle elf Werte müssen angegeben sein
+                If arrTmp2.Length > 10 Then
                     '   Parameter erzeugen
                     Dim objParam As New clsSQL_Parameter
                     With objParam

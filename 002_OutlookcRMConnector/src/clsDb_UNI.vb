@@ -42,7 +42,8 @@ Public Class clsDb_UNI
 
   Protected Overridable Sub Dispose(disposing As Boolean)
     If Not Me.disposedValue Then
-      ' This only marks the watcher stopped; StopTracing is what aborts the thread.
+      ' StopTracing aborts the thread, also when the caller did not stop it first.
+      StopTracing()
       bolIsStopped = True
       objLogger.Write("Db watcher disposed", UNI_Logger.Log.UNILOG_MSGLEVEL.DEBUG_VERBOSE, Reflection.MethodBase.GetCurrentMethod().DeclaringType.Name, Reflection.MethodBase.GetCurrentMethod().Name, System.Threading.Thread.CurrentThread.ManagedThreadId.ToString)
       If Not objConnection Is Nothing Then
@@ -175,7 +176,7 @@ Public Class clsDb_UNI
 
             End If
 
-            If strTables.Contains("'" & .Table_KOMMUNIKATION & "'") Then
+            If strOtherPart.Length > 0 AndAlso strTables.Contains("'" & .Table_KOMMUNIKATION & "'") Then
 
               strOtherQuery = "SELECT l.[SID]
       ,l.[EventSerial]

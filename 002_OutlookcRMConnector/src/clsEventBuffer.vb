@@ -197,7 +197,7 @@ Public Class clsEventBuffer
                     thrdBasicSync.IsBackground = True
 
                     'Start thread
-                    thrdBasicSync.Start()
+                    thrdBasicSync.Start(strNextSyncType)
                 End If
             Else 'Event sync
                 'Extract connection info
@@ -301,13 +301,13 @@ Public Class clsEventBuffer
     End Property
 
     ''' <summary>
-    ''' Reads strNextSyncType when the thread runs, not when it was started, so it gets whatever
-    ''' SetEvent stored last.
+    ''' Gets the sync type that SetEvent stored when it started the thread, so a later request
+    ''' does not change it.
     ''' </summary>
-    Private Sub DoBasicSync()
-        If strNextSyncType.Length > 0 Then
+    Private Sub DoBasicSync(ByVal SyncType As Object)
+        If CStr(SyncType).Length > 0 Then
             Dim objCRMSync As New clsSyncAll
-            objCRMSync.SyncAll(strNextSyncType)
+            objCRMSync.SyncAll(CStr(SyncType))
         End If
     End Sub
 

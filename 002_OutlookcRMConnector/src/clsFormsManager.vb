@@ -178,6 +178,13 @@ Public Class clsFormsManager
         Next
     End Sub
 
+    ''' <summary>
+    ''' Führt die Aktion auf dem UI-Thread aus, ohne auf sie zu warten.
+    ''' </summary>
+    Public Sub RunOnUIThread(ByVal Action As MethodInvoker)
+        If IsUIThread() Then Action() Else objInvoker.BeginInvoke(Action)
+    End Sub
+
 #End Region
 
 #Region "Private Helper"

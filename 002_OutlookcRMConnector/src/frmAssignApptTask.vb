@@ -107,12 +107,14 @@ Public Class frmAssignApptTask
         grdDumps.DisplayLayout.Bands(0).Columns("Contact").Header.Caption = GetCultureString("000246") ' Kontakt
 
         ' Refilling keeps the items in the current language, which the Select Case in
-        ' CreatecRMEntry relies on.
+        ' CreatecRMEntry relies on. The selected type stays selected.
+        Dim intType As Integer = cmbType.SelectedIndex
         With cmbType.Items
             .Clear()
             .Add(GetCultureString("000247")) ' Termin
             .Add(GetCultureString("000248")) ' Aufgabe
         End With
+        cmbType.SelectedIndex = intType
         ' Without SetDefault, the delegate list starts with nothing selected.
         Fill_UserList(cmbUser, True)
         Fill_UserList(cmbDel)

@@ -729,7 +729,7 @@ Partial Public Class frmOptions
                     .Add(New clsPropertyGrid.PropertyGridEntry("FIRM_SID", strCultureKey, "ID", objConnector.Settings.FIRM_SID, "DropDown", vlFirmFields, "SID_FIRMEN", "", modLanguage.GetCultureString("000881"), , , True))
 
                     '20171107
-                    .Add(New clsPropertyGrid.PropertyGridEntry("FIRM_Kennung", strCultureKey, modLanguage.GetCultureString("001141"), objConnector.Settings.PERS_Kennung, "DropDown", vlPersFields, "KUNDENNUMM", "", modLanguage.GetCultureString("001143")))
+                    .Add(New clsPropertyGrid.PropertyGridEntry("FIRM_Kennung", strCultureKey, modLanguage.GetCultureString("001141"), objConnector.Settings.FIRM_Kennung, "DropDown", vlFirmFields, "KUNDENNUMM", "", modLanguage.GetCultureString("001143")))
 
                     .Add(New clsPropertyGrid.PropertyGridEntry("FIRM_Firma1", strCultureKey, modLanguage.GetCultureString("000268"), objConnector.Settings.FIRM_Firma1, "DropDown", vlFirmFields, "FIRMA", "", modLanguage.GetCultureString("000882"), , , True))
                     .Add(New clsPropertyGrid.PropertyGridEntry("FIRM_Firma2", strCultureKey, modLanguage.GetCultureString("000268") & " 2", objConnector.Settings.FIRM_Firma2, "DropDown", vlFirmFields, "FIRMA2", "", modLanguage.GetCultureString("000883")))

@@ -1027,7 +1027,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
                               "     UNION ALL" & vbCrLf & _
                               "     SELECT i.[" & .PERS_SID & "]" & vbCrLf
                 If (.PERS_LOESCH_CHECK.Length > 0) Then
-                  SQLCommand &= "          , CASE IsNULL([" & .PERS_LOESCH_CHECK & "], 0)" & vbCrLf & _
+                  SQLCommand &= "          , CASE IsNULL(i.[" & .PERS_LOESCH_CHECK & "], 0)" & vbCrLf & _
                                 "              WHEN 0 THEN 2" & vbCrLf & _
                                 "              ELSE 3" & vbCrLf & _
                                 "            END AS [ACTION]" & vbCrLf
@@ -1364,7 +1364,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
                                 "     UNION ALL" & vbCrLf & _
                                 "     SELECT i.[" & .FIRM_SID & "]" & vbCrLf
                   If (.FIRM_LOESCH_CHECK.Length > 0) Then
-                    SQLCommand &= "          , CASE IsNULL([" & .FIRM_LOESCH_CHECK & "], 0)" & vbCrLf & _
+                    SQLCommand &= "          , CASE IsNULL(i.[" & .FIRM_LOESCH_CHECK & "], 0)" & vbCrLf & _
                                   "              WHEN 0 THEN 2" & vbCrLf & _
                                   "              ELSE 3" & vbCrLf & _
                                   "            END AS [ACTION]" & vbCrLf
@@ -1608,7 +1608,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
                                 "	DECLARE curOLCKOMM CURSOR LOCAL FAST_FORWARD FOR" & vbCrLf & _
                                 "		SELECT i.[" & .KOMM_SID & "]" & vbCrLf & _
                                 "			 , 1 AS [ACTION]" & vbCrLf & _
-                                "			 , CASE UPPER(it.[" & .Type_Name & "])" & vbCrLf & _
+                                "			 , CASE UPPER(" & IIf((.TypDirModel = 1), "i.[" & .KOMM_Typ & "]", "it.[" & .Type_Name & "]") & ")" & vbCrLf & _
                                 "				 WHEN " & objDbTemp.GetSQLString(.TypeID_Appt_Disp.ToUpper) & " THEN 'Appointment'" & vbCrLf & _
                                 "				 WHEN " & objDbTemp.GetSQLString(.TypeID_Task_Disp.ToUpper) & " THEN 'Task'" & vbCrLf & _
                                 "				 ELSE ''" & vbCrLf & _
@@ -1699,7 +1699,7 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
                                 "		SELECT d.[" & .KOMM_SID & "]" & vbCrLf & _
                                 "			 , 3 AS [ACTION]" & vbCrLf & _
                                 "			 , NULL AS [TYP_i]" & vbCrLf & _
-                                "			 , CASE UPPER(dt.[" & .Type_Name & "])" & vbCrLf & _
+                                "			 , CASE UPPER(" & IIf((.TypDirModel = 1), "d.[" & .KOMM_Typ & "]", "dt.[" & .Type_Name & "]") & ")" & vbCrLf & _
                                 "				 WHEN " & objDbTemp.GetSQLString(.TypeID_Appt_Disp.ToUpper) & " THEN 'Appointment'" & vbCrLf & _
                                 "				 WHEN " & objDbTemp.GetSQLString(.TypeID_Task_Disp.ToUpper) & " THEN 'Task'" & vbCrLf & _
                                 "				 ELSE ''" & vbCrLf & _
@@ -1708,10 +1708,10 @@ CREATE TABLE [dbo].[selratec_WELROTRA_DbCtrl](
                                 "			 , dm.[" & .EMP_UserName & "] AS [CRMUSERNAME_d]" & vbCrLf & _
                                 "			 , d.[" & .KOMM_LastUser & "]" & vbCrLf & _
                                 "		  FROM deleted d" & vbCrLf & _
-                                "			INNER JOIN [dbo].[" & .Table_TYP & "] dt ON dt.[" & .Type_ID & "] = d.[" & .KOMM_Typ & "]" & vbCrLf & _
+                                IIf((.TypDirModel <> 1), "			INNER JOIN [dbo].[" & .Table_TYP & "] dt ON dt.[" & .Type_ID & "] = d.[" & .KOMM_Typ & "]" & vbCrLf, "") & _
                                 "			LEFT JOIN inserted i ON i.[" & .KOMM_SID & "] = d.[" & .KOMM_SID & "]" & vbCrLf & _
                                 "			LEFT JOIN [dbo].[" & .Table_EMP & "] dm ON dm.[" & strEmp_AddSID & "] = d.[" & .KOMM_REL_Emp & "]" & vbCrLf & _
-                                "		 WHERE (IsNULL(UPPER(dt.[" & .Type_Name & "]), '') IN (" & _
+                                "		 WHERE (IsNULL(UPPER(" & IIf((.TypDirModel = 1), "d.[" & .KOMM_Typ & "]", "dt.[" & .Type_Name & "]") & "), '') IN (" & _
                                                   objDbTemp.GetSQLString(.TypeID_Appt_Disp.ToUpper) & ", " & _
                                                   objDbTemp.GetSQLString(.TypeID_Task_Disp.ToUpper) & "))" & vbCrLf & _
                                 "		   AND (i.[" & .KOMM_SID & "] IS NULL);" & vbCrLf & _
