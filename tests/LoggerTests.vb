@@ -53,7 +53,7 @@ Public Class LoggerTests
                                                                                                       End Sub)).ToList
             lstThreads.ForEach(Sub(t) t.Start())
             lstThreads.ForEach(Sub(t) t.Join())
-                        Assert.True(WaitFor(Function()
+            Assert.True(WaitFor(Function()
                                     strData = File.ReadAllText(Path.Combine(strLogDir, "debug.log"))
                                     Return Enumerable.Range(1, 4).All(Function(n) strData.Contains("t" & n & "-1000!"))
                                 End Function, 20))

@@ -553,16 +553,16 @@ Public Class Log
                     If nCount > 0 Then
                         Try
                             My.Computer.FileSystem.WriteAllText(logpath, strData, True, objSettings.Encoding)
-                            While nCount > 0
-                                ' Messages are removed from the front only after the append
-                                ' succeeded, so a failed write leaves them in the buffer for the
-                                ' next round. Write adds new messages at the end, so removing
-                                ' index 1 nCount times takes exactly the batch that was written.
-                                SyncLock Me.colMessages
+                            SyncLock Me.colMessages
+                                While nCount > 0
+                                    ' Messages are removed from the front only after the append
+                                    ' succeeded, so a failed write leaves them in the buffer for the
+                                    ' next round. Write adds new messages at the end, so removing
+                                    ' index 1 nCount times takes exactly the batch that was written.
                                     Me.colMessages.Remove(1)
-                                End SyncLock
-                                nCount -= 1
-                            End While
+                                    nCount -= 1
+                                End While
+                            End SyncLock
                         Catch ex2 As Exception
 
                         End Try
